@@ -1,0 +1,23 @@
+Imports System.IO
+Imports System.Configuration.ConfigurationElementCollection
+Public Class EventLogger
+    Public Shared Sub Write(ByVal message As String, ByVal source As Object, Optional ByVal is_exeception As Boolean = False)
+        ' Exceptions are written even when logging is turned off.
+        If Globals.Settings.EnableLogging Or is_exeception Then
+            Dim log_dir As String = Globals.Settings.LogFileDirectory
+
+            If Not log_dir.EndsWith("\") Then log_dir &= "\"
+            ' One file per local calendar day; exception entries go to a separate file with an
+            ' "_errors" suffix for the same day.
+            Dim logfile_name As String = Date.Now.ToString("yyyy\-MM\-dd")
+            If is_exeception Then logfile_name &= "_errors"
+            logfile_name = log_dir & logfile_name & ".txt"
+
+            ' Opened in append mode, so earlier entries for the day are kept.
+            Dim sw As StreamWriter = New StreamWriter(logfile_name, True)
+            Using sw
+                sw.WriteLine(DateTime.Now & vbTab & message & vbTab & source.ToString())
+            End Using
+        End If
+    End Sub
+End Class
