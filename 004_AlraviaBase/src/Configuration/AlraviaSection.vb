@@ -130,11 +130,10 @@ Namespace Configuration
         End Property
 
         ''' <summary>
-        ''' Default property, so section(id) finds a component by its numeric id rather than by
-        ''' name. It scans in configuration order and returns the first element whose component_id
+        ''' Finds a component by its numeric id rather than by name. It scans in configuration order and returns the first element whose component_id
         ''' matches. It returns Nothing when none match.
         ''' </summary>
-        Default ReadOnly Property GetComponentSectionByComponentID(ByVal component_id As Integer) As ComponentElement
+        ReadOnly Property GetComponentSectionByComponentID(ByVal component_id As Integer) As ComponentElement
             Get
                 Dim foundit As Integer = 0
                 Dim IsDisposable As Boolean = False

@@ -137,6 +137,40 @@ Namespace Configuration
 
     End Class
 
+    Public Class SettingsElement
+        Inherits ConfigurationElement
+        <ConfigurationProperty("name", IsKey:=True, IsRequired:=True)> _
+        Public Property Name() As String
+            Get
+                Return Me("name").ToString
+            End Get
+            Set(ByVal value As String)
+                Me("name") = value
+            End Set
+        End Property
+        <ConfigurationProperty("value", DefaultValue:="")> _
+        Public Property Value() As String
+            Get
+                Return Me("value").ToString
+            End Get
+            Set(ByVal value As String)
+                Me("value") = value
+            End Set
+        End Property
+    End Class
+    Public Class UrlElement
+        Inherits ConfigurationElement
+        <ConfigurationProperty("name", IsKey:=True, IsRequired:=True)> _
+        Public Property Name() As String
+            Get
+                Return Me("name").ToString
+            End Get
+            Set(ByVal value As String)
+                Me("name") = value
+            End Set
+        End Property
+    End Class
+
 End Namespace
 Public Class Globals
     Public Shared Function Settings() As Configuration.AlraviaSection

@@ -42,11 +42,11 @@ Namespace Configuration
         ''' </summary>
         Shared ReadOnly Property VirtualPath() As String
             Get
-                Dim virtualPath As String = HttpContext.Current.Request.ApplicationPath
-                If Not virtualPath.EndsWith("/") Then
-                    virtualPath += "/"
+                Dim app_path As String = HttpContext.Current.Request.ApplicationPath
+                If Not app_path.EndsWith("/") Then
+                    app_path += "/"
                 End If
-                Return virtualPath
+                Return app_path
             End Get
         End Property
 
