@@ -6,7 +6,7 @@ Public Class EventLogger
         If Globals.Settings.EnableLogging Or is_exeception Then
             Dim log_dir As String = Globals.Settings.LogFileDirectory
 
-            If Not log_dir.EndsWith("\") Then log_dir &= "\"
+            If Not log_dir.EndsWith(Path.DirectorySeparatorChar) Then log_dir &= Path.DirectorySeparatorChar
             ' One file per local calendar day; exception entries go to a separate file with an
             ' "_errors" suffix for the same day.
             Dim logfile_name As String = Date.Now.ToString("yyyy\-MM\-dd")

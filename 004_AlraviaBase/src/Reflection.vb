@@ -76,4 +76,15 @@ Public MustInherit Class CustomWebEvent
     Public Sub New(ByVal message As String, ByVal eventSource As Object, ByVal eventCode As Integer)
         MyBase.New(message, eventSource, eventCode)
     End Sub
+
+    ''' <summary>
+    ''' Mono has no health monitoring: its WebBaseEvent.Raise throws NotImplementedException. There
+    ''' the event goes nowhere, as a custom event does under the default health-monitoring rules.
+    ''' </summary>
+    Public Overrides Sub Raise()
+        Try
+            MyBase.Raise()
+        Catch ex As NotImplementedException
+        End Try
+    End Sub
 End Class

@@ -32,6 +32,9 @@ Public Class HostedApp
         HttpContext.Current = New HttpContext(New HttpRequest("", "http://127.0.0.1/", ""), New HttpResponse(New IO.StringWriter()))
         Try
             body()
+        Catch ex As Exception
+            ' xunit's exceptions do not cross application domains; their text does.
+            Throw New Exception(ex.ToString())
         Finally
             HttpContext.Current = Nothing
         End Try

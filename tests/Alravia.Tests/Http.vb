@@ -47,7 +47,20 @@ Public Class Http
         Return Send("POST", target, body, Nothing)
     End Function
 
-    Public Function Send(ByVal method As String, ByVal path As String, ByVal body As String, ByVal headers As Dictionary(Of String, String)) As Answer
+    ''' <summary>Posts the page's hidden fields, the given fields and one file of text content as multipart/form-data.</summary>
+    Public Function PostFile(ByVal page As Answer, ByVal fields As Dictionary(Of String, String), ByVal fileField As String, ByVal fileName As String, ByVal content As String) As Answer
+        Dim b As String = "alravia" & DateTime.Now.Ticks.ToString(), body As New Text.StringBuilder()
+        For Each m As Match In Regex.Matches(page.Body, "<input[^>]*type=""hidden""[^>]*name=""([^""]*)""[^>]*value=""([^""]*)""", RegexOptions.IgnoreCase)
+            If Not fields.ContainsKey(m.Groups(1).Value) Then fields(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
+        Next
+        For Each kv In fields
+            body.Append("--" & b & vbCrLf & "Content-Disposition: form-data; name=""" & kv.Key & """" & vbCrLf & vbCrLf & kv.Value & vbCrLf)
+        Next
+        body.Append("--" & b & vbCrLf & "Content-Disposition: form-data; name=""" & fileField & """; filename=""" & fileName & """" & vbCrLf & vbCrLf & content & vbCrLf & "--" & b & "--" & vbCrLf)
+        Return Send("POST", page.Url, body.ToString(), Nothing, "multipart/form-data; boundary=" & b)
+    End Function
+
+    Public Function Send(ByVal method As String, ByVal path As String, ByVal body As String, ByVal headers As Dictionary(Of String, String), Optional ByVal contentType As String = "application/x-www-form-urlencoded") As Answer
         Dim url As String = If(path.StartsWith("http"), path, BaseUrl & path)
         Dim req As HttpWebRequest = CType(WebRequest.Create(url), HttpWebRequest)
         req.Method = method
@@ -61,7 +74,7 @@ Public Class Http
             Next
         End If
         If body IsNot Nothing Then
-            req.ContentType = "application/x-www-form-urlencoded"
+            req.ContentType = contentType
             Dim bytes As Byte() = Text.Encoding.UTF8.GetBytes(body)
             req.ContentLength = bytes.Length
             Using s = req.GetRequestStream()

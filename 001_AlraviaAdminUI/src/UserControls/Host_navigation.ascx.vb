@@ -42,7 +42,7 @@ Namespace UserControls
                 'Preview
                 If Not Groove.admin_current_node Is Nothing Then
                     ' Redirect nodes get no preview link.
-                    If Groove.admin_current_node.node_type <> NodeType.ContentRedirect Then
+                    If Groove.admin_current_node.node_type <> NodeType.ExternalUrl Then
                         ' GetLink can throw, and a failing link hides the preview instead of
                         ' breaking the panel.
                         Try
@@ -152,7 +152,7 @@ Namespace UserControls
             ' A first publish is added only when the insert returned a positive id.
             If root_id > 0 Then
                 'Add default first Publish
-                Publish.InsertPublish(root_id, Date.Now, "c", "")
+                BLL.Publish.InsertPublish(root_id, Date.Now, "c", "")
             End If
 
 

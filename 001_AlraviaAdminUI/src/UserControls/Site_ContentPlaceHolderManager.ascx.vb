@@ -18,7 +18,7 @@ Partial Public Class Site_ContentPlaceHolderManager
         ' page use the current admin node. Only page shows the designer and reads the working
         ' publish id.
         Select Case usage
-            Case cphmanager_usage.embedded
+            Case cphmanager_usage.embedded_controls
                 obj_node = Node.GetNode(Groove.admin_root.embedded_control_node_id)
                 cphmanager_items_title = "Place a user control in this host's embedded controls"
             Case cphmanager_usage.layout
@@ -37,7 +37,7 @@ Partial Public Class Site_ContentPlaceHolderManager
             "<span class='buttonWrap'><button type='button' class='button add reveal'>+</button><span>", 
             cphmanager_items_title, "</span></span>")
 
-        If obj_node Is Nothing OrElse obj_node.node_type_id <> ENums.node_types.content Then
+        If obj_node Is Nothing OrElse obj_node.node_type_id <> NodeType.WebPage Then
             'Controls on the page node can be added from the sitemap admin
             Me.Visible = False
             Exit Sub

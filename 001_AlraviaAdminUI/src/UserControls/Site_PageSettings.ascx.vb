@@ -8,6 +8,7 @@ Imports System.Web.UI.HtmlControls
 
 Imports Alravia.Core.BLL
 Imports Alravia.Core.UI
+Imports Alravia.Core.UI.Groove
 
 Namespace UserControls
 Partial Public Class Site_PageSettings

@@ -1,7 +1,6 @@
 Imports Alravia.Core
 Imports Alravia.Core.BLL
 Imports Alravia.Admin.UI.Controls
-Imports Alravia.Core.Data
 Imports Alravia.Core.UI
 Imports System.Web.UI
 

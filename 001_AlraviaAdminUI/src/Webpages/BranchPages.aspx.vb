@@ -314,7 +314,7 @@ Namespace Webpages
         Private Function ShowSortFields() As Boolean
             ' Root-level listings always show the sort fields.
             If parent_node Is Nothing Then Return True
-            If parent_node.child_sort_type = ChildSortType.Alpha Or parent_node.child_sort_type = ChildSortType.AlphaDesc Then
+            If parent_node.child_sort_type = ChildSortType.ManualNodesInsertedFirst Or parent_node.child_sort_type = ChildSortType.ManualNodesInsertedLast Then
                 Return True
             End If
             Return False

@@ -113,6 +113,7 @@ Partial Public Class FileManager
     End Function
 
     Private Sub BindPage()
+        If dir_files Is Nothing Then dir_files = Directory.GetFiles(Server.MapPath("~" & upload_directory))
         rpt_files.DataSource = dir_files
         rpt_files.DataBind()
 

@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Collections.Generic
+Imports System.Web.UI.WebControls
 Imports Alravia.Core
 Imports Alravia.Core.UI
 Imports Alravia.Admin.UI.Controls

@@ -1,5 +1,4 @@
 Imports Alravia.Core
-Imports Alravia.Core.BLL.MVC
 Imports Alravia.Admin.UI.Controls
 Namespace Webpages
 Partial Class PingServices

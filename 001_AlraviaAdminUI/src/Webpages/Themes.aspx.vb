@@ -1,5 +1,4 @@
 Imports Alravia.Core.BLL
-Imports Alravia.Core.Tools
 Imports Alravia.Core.UI
 Imports System.IO
 Imports System.Collections.Generic
@@ -54,7 +53,7 @@ Partial Public Class Themes
     Protected Sub BindControl()
         pnl_delete.Visible = False
 
-        Dim kvps As Dictionary(Of String, Theme) = Theme.GetThemesDictionary(Groove.admin_root.root_id)
+        Dim kvps As Dictionary(Of String, Theme) = BLL.Theme.GetThemesDictionary(Groove.admin_root.root_id)
         Dim li As ListItem = Nothing
         For Each li In chkl_themes.Items
             'remove control would be an exact match to a theme name
@@ -72,12 +71,12 @@ Partial Public Class Themes
             ' ASP.NET Theme.
             .dropdownlist.Items.Insert(0, New ListItem("ASP.NET Themes not used", 0))
 
-            Dim rootthemes As List(Of Theme) = Theme.GetCurrentNodeThemes(Groove.admin_root.root_id)
+            Dim rootthemes As List(Of Theme) = BLL.Theme.GetCurrentNodeThemes(Groove.admin_root.root_id)
             If rootthemes.Count >= 1 Then
 
                 ' Only the first root theme is tested; if every node shares it, the host counts as
                 ' using one theme.
-                Dim allnodeshavetheme As Boolean = Theme.AllNodesInRootHaveTheme(Groove.admin_root.root_id, rootthemes(0).theme_id)
+                Dim allnodeshavetheme As Boolean = BLL.Theme.AllNodesInRootHaveTheme(Groove.admin_root.root_id, rootthemes(0).theme_id)
                 If allnodeshavetheme Then
                     Try
                         .dropdownlist.SelectedValue = rootthemes(0).theme_id.ToString
@@ -102,7 +101,7 @@ Partial Public Class Themes
         ' Visible only when at least one theme exists, so SelectedValue is never read from an
         ' empty dropdown.
         If up_themeconfig.Visible Then
-            Dim ss_theme As Theme = Theme.GetTheme(CInt(ddl_theme_config.SelectedValue))
+            Dim ss_theme As Theme = BLL.Theme.GetTheme(CInt(ddl_theme_config.SelectedValue))
             hyp_stylesheeteditor.NavigateUrl = String.Format("{0}StyleSheetEditor.aspx?theme={1}", Groove.path_admin_host, ss_theme.theme_id.ToString)
             Dim t_manifest As ThemeCSSManifest = ss_theme.manifest
 
@@ -120,14 +119,14 @@ Partial Public Class Themes
     Protected Sub chkl_themes_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkl_themes.SelectedIndexChanged
 
         Dim chkl As CheckBoxList = DirectCast(sender, CheckBoxList)
-        Dim kvps As Dictionary(Of String, Theme) = Theme.GetThemesDictionary(Groove.admin_root.root_id)
+        Dim kvps As Dictionary(Of String, Theme) = BLL.Theme.GetThemesDictionary(Groove.admin_root.root_id)
 
         Dim li As ListItem = Nothing
         For Each li In chkl.Items
             Dim success As Boolean = False
             'insert control would not be an exact match to a theme name
             If Not kvps.ContainsKey(li.Text) And li.Selected Then
-                Theme.InsertTheme(li.Text, Groove.admin_root.root_id)
+                BLL.Theme.InsertTheme(li.Text, Groove.admin_root.root_id)
                 success = True
                 lit_success.Visible = True
                 Groove.RefreshPage()
@@ -154,7 +153,7 @@ Partial Public Class Themes
         Dim lb As LinkButton = DirectCast(sender, LinkButton)
         Dim theme_id As Integer = CInt(lb.CommandArgument)
 
-        Dim success As Boolean = Theme.DeleteTheme(theme_id)
+        Dim success As Boolean = BLL.Theme.DeleteTheme(theme_id)
         Groove.RefreshPage()
     End Sub
 
@@ -238,7 +237,7 @@ Partial Public Class Themes
         If Not lht Is Nothing Then
             Dim css_path As String = lht.CommandArgument
             ' Edits apply to whichever theme is selected in ddl_theme_config.
-            Dim current_theme As Theme = Theme.GetTheme(CInt(ddl_theme_config.SelectedValue))
+            Dim current_theme As Theme = BLL.Theme.GetTheme(CInt(ddl_theme_config.SelectedValue))
             Dim success As Boolean = current_theme.manifest.UpdateStyleSheetMedia(css_path, lht.Text)
             BindControl()
         End If
@@ -248,7 +247,7 @@ Partial Public Class Themes
         Dim lhddl As Controls.LabelHiddenDropDownBox = sender
         If Not lhddl Is Nothing Then
             Dim css_path As String = lhddl.CommandArgument
-            Dim current_theme As Theme = Theme.GetTheme(CInt(ddl_theme_config.SelectedValue))
+            Dim current_theme As Theme = BLL.Theme.GetTheme(CInt(ddl_theme_config.SelectedValue))
             Dim success As Boolean = current_theme.manifest.SetStyleSheetGroup(css_path, lhddl.dropdownlist.SelectedValue)
             BindControl()
         End If
@@ -256,7 +255,7 @@ Partial Public Class Themes
 
     Protected Sub chk_manifest_CheckChanged(sender As Object, e As System.EventArgs) Handles chk_manifest_compress.CheckedChanged, chk_manifest_removewhitespace.CheckedChanged, chk_manifest_bundle.CheckedChanged
         ' All three flags are written from the current checkboxes, whichever one raised the event.
-        Dim t_manifest As ThemeCSSManifest = Theme.GetTheme(CInt(ddl_theme_config.SelectedValue)).manifest
+        Dim t_manifest As ThemeCSSManifest = BLL.Theme.GetTheme(CInt(ddl_theme_config.SelectedValue)).manifest
 
         If Not t_manifest Is Nothing Then
             t_manifest.bundle = chk_manifest_bundle.Checked

@@ -3,6 +3,7 @@ Imports System.Web.UI.WebControls
 Imports Alravia
 Imports Alravia.Core
 Imports Alravia.Core.UI
+Imports Alravia.Core.UI.Groove
 Imports Alravia.Core.BLL
 
 Namespace Webpages
@@ -89,7 +90,7 @@ Partial Public Class UserControlEditor
             If Me.lbl_txt_ascx_name.Visible Then Me.lbl_txt_ascx_name.Visible = False
             Me.txt_ascx.Text = GetTextFileContents(Me.file_path)
             ' The delete wizard is hidden for registered controls and their editors.
-            Me.dwiz.Visible = Not ProtectedPages.Contains(Me.ddl_ascx.SelectedValue)
+            Me.dwiz.Visible = Not ProtectedPages.Contains(Me.Server.MapPath("~" & Me.ddl_ascx.SelectedValue))
             Me.designer_info.Visible = True
 
             ' For example, "/controls/MyMenu.ascx" gives the tag name "mymenu".

@@ -23,6 +23,7 @@ Public Enum SitemapChangeFrequency
     monthly
     yearly
     never
+    always
 End Enum
 
 Public Enum NodeType
@@ -30,6 +31,10 @@ Public Enum NodeType
     Folder = 2
     ExternalUrl = 3
     LocalFile = 4
+    ''' <summary>
+    ''' No seeded node type row has this id; the admin header hides the preview link for it.
+    ''' </summary>
+    Control_Module = 5
 End Enum
 
 Public Enum PublishTaskAction

@@ -33,17 +33,17 @@ Namespace BLL
 #Region "public static methods"
         Public Shared Function GetNodeControl(ByVal node_control_id As Integer) As NodeControl
             Dim cacheKey As String = "nodecontrol_nodecontrol_" + node_control_id.ToString()
-            Dim bizobject As NodeControl = Nothing
+            Dim retval As NodeControl = Nothing
             ' And evaluates both sides, so the cache is read even with caching off; only the flag
             ' decides whether a hit is used. A Nothing result never counts as a hit, so a missing
             ' row goes back to the provider on every call.
             If ControlBase.ProviderSettings().EnableCaching = True And Not BizObject.Cache(cacheKey) Is Nothing Then
-                bizobject = DirectCast(BizObject.Cache(cacheKey), NodeControl)
+                retval = DirectCast(BizObject.Cache(cacheKey), NodeControl)
             Else
-                bizobject = GetNodeControlFromNodeControlDetails(CoreProvider.Control().GetNodeControl(node_control_id))
-                ControlBase.CacheData(cacheKey, bizobject)
+                retval = GetNodeControlFromNodeControlDetails(CoreProvider.Control().GetNodeControl(node_control_id))
+                ControlBase.CacheData(cacheKey, retval)
             End If
-            Return bizobject
+            Return retval
         End Function
 
         Public Shared Function GetNodeControls() As List(Of NodeControl)
@@ -51,14 +51,14 @@ Namespace BLL
             ' InsertNodeControl and DeleteNodeControl pass to PurgeCacheItems. Keep that start on
             ' any new list key.
             Dim cacheKey As String = "nodecontrol_nodecontrols"
-            Dim bizobject As List(Of NodeControl) = Nothing
+            Dim retval As List(Of NodeControl) = Nothing
             If ControlBase.ProviderSettings().EnableCaching = True And Not BizObject.Cache(cacheKey) Is Nothing Then
-                bizobject = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
+                retval = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
             Else
-                bizobject = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControls())
-                ControlBase.CacheData(cacheKey, bizobject)
+                retval = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControls())
+                ControlBase.CacheData(cacheKey, retval)
             End If
-            Return bizobject
+            Return retval
         End Function
 
         ''' <summary>
@@ -67,56 +67,56 @@ Namespace BLL
         ''' </summary>
         Public Shared Function GetNodeControlsByNodeID(ByVal node_id As Integer, Optional ByVal publish_id As Integer = 0) As List(Of NodeControl)
             Dim cacheKey As String = "nodecontrol_nodecontrols_node_" + node_id.ToString() + "_publish_" + publish_id.ToString()
-            Dim bizobject As List(Of NodeControl) = Nothing
+            Dim retval As List(Of NodeControl) = Nothing
             If ControlBase.ProviderSettings().EnableCaching = True And Not BizObject.Cache(cacheKey) Is Nothing Then
-                bizobject = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
+                retval = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
             Else
-                bizobject = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByNodeID(node_id, publish_id))
-                ControlBase.CacheData(cacheKey, bizobject)
+                retval = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByNodeID(node_id, publish_id))
+                ControlBase.CacheData(cacheKey, retval)
             End If
-            Return bizobject
+            Return retval
         End Function
 
         Public Shared Function GetNodeControlsByNodeID(ByVal node_id As Integer, ByVal display As Boolean) As List(Of NodeControl)
             ' The key ends in True or False, so it never meets the publish overload's key, which
             ' has "_publish_" after the node id.
             Dim cacheKey As String = "nodecontrol_nodecontrols_node_" + node_id.ToString() + "_" + display.ToString()
-            Dim bizobject As List(Of NodeControl) = Nothing
+            Dim retval As List(Of NodeControl) = Nothing
             If ControlBase.ProviderSettings().EnableCaching = True And Not BizObject.Cache(cacheKey) Is Nothing Then
-                bizobject = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
+                retval = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
             Else
                 ' CInt maps True to -1 and False to 0, and that number goes to the provider in the
                 ' publish_id position. False therefore asks the provider the same as
                 ' GetNodeControlsByNodeID(node_id, 0), but the result is cached under a separate
                 ' key.
-                bizobject = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByNodeID(node_id, CInt(display)))
-                ControlBase.CacheData(cacheKey, bizobject)
+                retval = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByNodeID(node_id, CInt(display)))
+                ControlBase.CacheData(cacheKey, retval)
             End If
-            Return bizobject
+            Return retval
         End Function
 
         Public Shared Function GetNodeControlsByControlID(ByVal control_id As Integer) As List(Of NodeControl)
             Dim cacheKey As String = "nodecontrol_nodecontrols_control_" + control_id.ToString()
-            Dim bizobject As List(Of NodeControl) = Nothing
+            Dim retval As List(Of NodeControl) = Nothing
             If ControlBase.ProviderSettings().EnableCaching = True And Not BizObject.Cache(cacheKey) Is Nothing Then
-                bizobject = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
+                retval = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
             Else
-                bizobject = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByControlID(control_id))
-                ControlBase.CacheData(cacheKey, bizobject)
+                retval = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByControlID(control_id))
+                ControlBase.CacheData(cacheKey, retval)
             End If
-            Return bizobject
+            Return retval
         End Function
 
         Public Shared Function GetNodeControlsByNodeIDAndControlID(ByVal node_id As Integer, ByVal control_id As Integer) As List(Of NodeControl)
             Dim cacheKey As String = "nodecontrol_nodecontrols_node_" + node_id.ToString() + "_control_" + control_id.ToString() + "_node"
-            Dim bizobject As List(Of NodeControl) = Nothing
+            Dim retval As List(Of NodeControl) = Nothing
             If ControlBase.ProviderSettings().EnableCaching = True And Not BizObject.Cache(cacheKey) Is Nothing Then
-                bizobject = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
+                retval = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
             Else
-                bizobject = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByNodeIDAndControlID(node_id, control_id))
-                ControlBase.CacheData(cacheKey, bizobject)
+                retval = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByNodeIDAndControlID(node_id, control_id))
+                ControlBase.CacheData(cacheKey, retval)
             End If
-            Return bizobject
+            Return retval
         End Function
 
         Public Shared Function GetNodeControlsByContentPlaceHolder(ByVal node_id As Integer, ByVal publish_id As Integer, ByVal contentplaceholder As String) As List(Of NodeControl)
@@ -126,26 +126,26 @@ Namespace BLL
             ' existing node for master_template_id to be read.
             cacheKey = cacheKey + "_master_" + Node.GetNode(node_id).master_template_id.ToString()
 
-            Dim bizobject As List(Of NodeControl) = Nothing
+            Dim retval As List(Of NodeControl) = Nothing
             If ControlBase.ProviderSettings().EnableCaching = True And Not BizObject.Cache(cacheKey) Is Nothing Then
-                bizobject = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
+                retval = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
             Else
-                bizobject = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByContentPlaceHolder(node_id, publish_id, contentplaceholder))
-                ControlBase.CacheData(cacheKey, bizobject)
+                retval = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByContentPlaceHolder(node_id, publish_id, contentplaceholder))
+                ControlBase.CacheData(cacheKey, retval)
             End If
-            Return bizobject
+            Return retval
         End Function
 
         Public Shared Function GetNodeControlsByPublishID(ByVal publish_id As Integer, Optional ByVal node_id As Integer = 0) As List(Of NodeControl)
             Dim cacheKey As String = "nodecontrol_nodecontrols_publish_" + publish_id.ToString() + "_node_" + node_id.ToString()
-            Dim bizobject As List(Of NodeControl) = Nothing
+            Dim retval As List(Of NodeControl) = Nothing
             If ControlBase.ProviderSettings().EnableCaching = True And Not BizObject.Cache(cacheKey) Is Nothing Then
-                bizobject = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
+                retval = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
             Else
-                bizobject = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByPublishID(publish_id, node_id))
-                ControlBase.CacheData(cacheKey, bizobject)
+                retval = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByPublishID(publish_id, node_id))
+                ControlBase.CacheData(cacheKey, retval)
             End If
-            Return bizobject
+            Return retval
         End Function
 
         Public Shared Function GetNodeControlsToBePublishedByNodeID(ByVal publish_id As Integer, ByVal node_id As Integer) As List(Of NodeControl)
@@ -154,13 +154,13 @@ Namespace BLL
             ' The by-publish list is fetched before the cache test, so GetNodeControlsByPublishID
             ' runs on every call. On a hit, the copy held under this method's own key is returned
             ' instead.
-            Dim bizobject As List(Of NodeControl) = GetNodeControlsByPublishID(publish_id, node_id)
+            Dim retval As List(Of NodeControl) = GetNodeControlsByPublishID(publish_id, node_id)
             If ControlBase.ProviderSettings().EnableCaching = True And Not BizObject.Cache(cacheKey) Is Nothing Then
-                bizobject = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
+                retval = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
             Else
-                ControlBase.CacheData(cacheKey, bizobject)
+                ControlBase.CacheData(cacheKey, retval)
             End If
-            Return bizobject
+            Return retval
         End Function
 
         Public Shared Function GetOrphanedNodeControlsByNodeID(ByVal node_id As Integer, ByVal publish_id As Integer, ByVal contentplaceholders As List(Of String)) As List(Of NodeControl)
@@ -171,14 +171,14 @@ Namespace BLL
             ' must name an existing node.
             cacheKey = cacheKey + "_master_" + Node.GetNode(node_id).master_template_id.ToString()
 
-            Dim bizobject As List(Of NodeControl) = Nothing
+            Dim retval As List(Of NodeControl) = Nothing
             If ControlBase.ProviderSettings().EnableCaching = True And Not BizObject.Cache(cacheKey) Is Nothing Then
-                bizobject = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
+                retval = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
             Else
-                bizobject = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetOrphanedNodeControlsByNodeID(node_id, publish_id, contentplaceholders))
-                ControlBase.CacheData(cacheKey, bizobject)
+                retval = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetOrphanedNodeControlsByNodeID(node_id, publish_id, contentplaceholders))
+                ControlBase.CacheData(cacheKey, retval)
             End If
-            Return bizobject
+            Return retval
         End Function
 
         ''' <summary>
@@ -193,14 +193,14 @@ Namespace BLL
             ' The key starts with the control-setting text, not "nodecontrol_", so none of the
             ' purges in this class name it.
             Dim cacheKey As String = "controlsetting_controlsettings_nc_propertyname_" + property_name + "_value_" + Value
-            Dim bizobject As List(Of NodeControl) = Nothing
+            Dim retval As List(Of NodeControl) = Nothing
             If ControlBase.ProviderSettings().EnableCaching = True And Not BizObject.Cache(cacheKey) Is Nothing Then
-                bizobject = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
+                retval = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
             Else
-                bizobject = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByControlSetting(property_name, Value))
-                ControlBase.CacheData(cacheKey, bizobject)
+                retval = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByControlSetting(property_name, Value))
+                ControlBase.CacheData(cacheKey, retval)
             End If
-            Return bizobject
+            Return retval
         End Function
 
         Public Shared Function InsertNodeControl(ByVal node_id As Integer, ByVal control_id As Integer, ByVal Name As String, ByVal controlplaceholder As String, ByVal sort_order As Integer, Optional ByVal publish_id As Integer = 0, Optional ByVal display As Boolean = True) As Integer
@@ -415,14 +415,14 @@ Namespace BLL
 
         Public Shared Function GetControlHtml(ByVal node_control_id As Integer) As String
             Dim cacheKey As String = "nodecontrol_nodecontrol_html_" + node_control_id.ToString()
-            Dim bizobject As String = Nothing
+            Dim retval As String = Nothing
             If ControlBase.ProviderSettings().EnableCaching = True And Not BizObject.Cache(cacheKey) Is Nothing Then
-                bizobject = CStr(BizObject.Cache(cacheKey))
+                retval = CStr(BizObject.Cache(cacheKey))
             Else
-                bizobject = CoreProvider.Control().GetControlHtml(node_control_id)
-                ControlBase.CacheData(cacheKey, bizobject)
+                retval = CoreProvider.Control().GetControlHtml(node_control_id)
+                ControlBase.CacheData(cacheKey, retval)
             End If
-            Return bizobject
+            Return retval
         End Function
 
         Public Function InsertUpdateNodeControlHtml(ByVal content_html As String) As Boolean

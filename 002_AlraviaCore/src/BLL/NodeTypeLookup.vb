@@ -34,16 +34,16 @@ Namespace BLL
         ''' </summary>
         Public Shared Function GetNodeTypes() As List(Of NodeTypeLookup)
             Dim cacheKey As String = "node_nodetypes"
-            Dim bizobject As List(Of NodeTypeLookup) = Nothing
+            Dim retval As List(Of NodeTypeLookup) = Nothing
             ' And evaluates both sides, so the cache is read even with caching off; a Nothing
             ' entry is never used as a hit.
             If NodeBase.ProviderSettings().EnableCaching = True And Not BizObject.Cache(cacheKey) Is Nothing Then
-                bizobject = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeTypeLookup))
+                retval = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeTypeLookup))
             Else
-                bizobject = GetNodeTypeLookupCollectionFromNodeTypeDetailsList(CoreProvider.Node().GetNodeTypes())
-                NodeBase.CacheData(cacheKey, bizobject)
+                retval = GetNodeTypeLookupCollectionFromNodeTypeDetailsList(CoreProvider.Node().GetNodeTypes())
+                NodeBase.CacheData(cacheKey, retval)
             End If
-            Return bizobject
+            Return retval
         End Function
 
 #Region "private static methods"

@@ -45,8 +45,7 @@ Namespace BLL
         End Function
 
         Public Shared Function GetPublishes(ByVal root_id As Integer, ByVal publish_type As String) As List(Of Publish)
-            ' The key holds only publish_type, not root_id.
-            Dim cacheKey As String = "publish_publishes_" & publish_type 'either work or current
+            Dim cacheKey As String = "publish_publishes_" & publish_type & "_root_" & root_id.ToString 'either work or current
             Dim colPublishes As List(Of Publish) = Nothing
             If ProviderSettings.EnableCaching And BizObject.Cache(cacheKey) IsNot Nothing Then
                 colPublishes = DirectCast(BizObject.Cache(cacheKey), List(Of Publish))

@@ -259,7 +259,7 @@ Namespace BLL
                                                 String.Format( _
                                                 "{0}{1}", _
                                                 path_theme, _
-                                                s.Substring(s.LastIndexOf("\") + 1))))
+                                                System.IO.Path.GetFileName(s))))
                     _state = content_state.changed
                 End If
             Next

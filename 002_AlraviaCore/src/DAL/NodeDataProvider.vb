@@ -117,21 +117,21 @@ Namespace DAL
             Dim retval As String = "sort_order ASC"
 
             Select Case child_sort_type_id
-                Case CInt(Alravia.Core.ChildNodeSortType.PublishDateDescending)
+                Case CInt(BLL.ChildSortType.PublishDateDESC)
                     retval = "publish_date DESC"
-                Case CInt(Alravia.Core.ChildNodeSortType.PublishDateAscending)
+                Case CInt(BLL.ChildSortType.PublishDateASC)
                     retval = "publish_date ASC"
-                Case CInt(Alravia.Core.ChildNodeSortType.TitleAscending)
+                Case CInt(BLL.ChildSortType.MenuItemTextASC)
                     retval = "LOWER(menu_item_text) ASC"
-                Case CInt(Alravia.Core.ChildNodeSortType.TitleDescending)
+                Case CInt(BLL.ChildSortType.MenuItemTextDESC)
                     retval = "LOWER(menu_item_text) DESC"
-                Case CInt(Alravia.Core.ChildNodeSortType.PageTitleAscending)
+                Case CInt(BLL.ChildSortType.PageLinkTextASC)
                     retval = "LOWER(page_link_text) ASC"
-                Case CInt(Alravia.Core.ChildNodeSortType.PageTitleDescending)
+                Case CInt(BLL.ChildSortType.PageLinkTextDESC)
                     retval = "LOWER(page_link_text) DESC"
-                Case CInt(Alravia.Core.ChildNodeSortType.AlphabeticallyAscending)
+                Case CInt(BLL.ChildSortType.ManualNodesInsertedFirst)
                     retval = "sort_order ASC"
-                Case CInt(Alravia.Core.ChildNodeSortType.AlphabeticallyDescending)
+                Case CInt(BLL.ChildSortType.ManualNodesInsertedLast)
                     retval = "sort_order ASC"
             End Select
 

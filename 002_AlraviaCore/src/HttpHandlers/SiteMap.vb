@@ -67,6 +67,8 @@ Namespace HttpHandlers
                             changefreq = "never"
                         ElseIf (sitemap_change_frequency = SitemapChangeFrequency.yearly.ToString.Substring("0", 1)) Then
                             changefreq = "yearly"
+                        ElseIf (sitemap_change_frequency = SitemapChangeFrequency.always.ToString.Substring("0", 1)) Then
+                            changefreq = "always"
                         End If
 
                         writer.WriteElementString("changefreq", changefreq)

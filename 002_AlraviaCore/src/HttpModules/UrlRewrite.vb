@@ -34,6 +34,8 @@ Namespace HttpModules
             If (path_info.Contains(".ASPX") And Not path_info.StartsWith(admin_path) And Not pathExists) Then
 
                 Dim r As Root = Root.GetCurrentRoot()
+                ' An unknown host has no root and is left to the 404 of the missing file.
+                If r Is Nothing Then Return
                 ' Node lookup uses the uppercased, app-relative path.
                 Dim n As Node = Node.GetNodeByVirtualPathRewritten(r.root_id, path_info)
 

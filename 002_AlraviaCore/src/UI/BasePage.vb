@@ -7,12 +7,16 @@ Namespace UI
 #Region "methods"
 
         ''' <summary>
-        ''' An unknown host throws a 404 HttpException before any node lookup.
+        ''' An unknown host answers 404 before any node lookup.
         ''' </summary>
         Protected Overrides Sub OnPreInit(ByVal e As System.EventArgs)
             MyBase.OnPreInit(e)
             If Groove.site_root Is Nothing Then
-                Throw New Web.HttpException(404, "Server Name (Domain Name) not registered with Alravia")
+                ' Server Name (Domain Name) not registered with Alravia. Mono answers an
+                ' HttpException thrown here with 500, so the 404 is set directly.
+                Web.HttpContext.Current.Response.StatusCode = 404
+                Me.Response.End()
+                Exit Sub
             End If
 
             '301 re-direct to virtual link if node query string passed

@@ -383,16 +383,16 @@ Namespace UI
             Try
                 ' Only http and https URLs yield an HttpWebRequest. Any other scheme fails the
                 ' conversion, and Nothing is returned.
-                Dim req As Net.HttpWebRequest = Net.WebRequest.Create(url)
+                Dim req As System.Net.HttpWebRequest = System.Net.WebRequest.Create(url)
                 req.Headers("Accept-Encoding") = "gzip"
                 req.Headers("Accept-Language") = "en-us"
                 req.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
                 ' The gzip body is decompressed before it is read. The reader then decodes it as
                 ' UTF-8 unless a byte order mark says otherwise.
-                req.AutomaticDecompression = Net.DecompressionMethods.GZip
+                req.AutomaticDecompression = System.Net.DecompressionMethods.GZip
                 req.UserAgent = "Mozilla/5.0 (Windows; U; Windows NT 5.1; en-US;rv:1.8.1." & _
                     "3) Gecko/20070309 Firefox/2.0.0.3"
-                Using resp As Net.WebResponse = req.GetResponse()
+                Using resp As System.Net.WebResponse = req.GetResponse()
                     Using sr As New System.IO.StreamReader(resp.GetResponseStream)
                         Return sr.ReadToEnd()
                     End Using

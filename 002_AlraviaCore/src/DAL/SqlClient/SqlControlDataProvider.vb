@@ -175,7 +175,7 @@ Namespace DAL.SqlClient
 
                 Dim result As Integer = Me.ExecuteNonQuery(dbCommand)
 
-                Return result
+                Return CInt(dbCommand.Parameters("@control_id").Value)
             End Using
         End Function
 
@@ -287,7 +287,7 @@ Namespace DAL.SqlClient
 
         Public Overrides Function UpdateControlType(ByVal record As ControlTypeDetails) As Boolean
             Using conn As New SqlConnection(Me.ConnectionString)
-                Dim dbCommand As New SqlCommand("alravia_core_controltype_InsertControlType_sp", conn)
+                Dim dbCommand As New SqlCommand("alravia_core_controltype_UpdateControlType_sp", conn)
                 dbCommand.CommandType = Data.CommandType.StoredProcedure
 
                 With dbCommand.Parameters
@@ -387,7 +387,7 @@ Namespace DAL.SqlClient
 
                 Dim result As Integer = Me.ExecuteNonQuery(dbCommand)
 
-                Return result
+                Return CInt(dbCommand.Parameters("@node_control_setting_id").Value)
             End Using
         End Function
 

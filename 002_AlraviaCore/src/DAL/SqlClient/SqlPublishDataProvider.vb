@@ -93,7 +93,7 @@ Namespace DAL.SqlClient
 
             Using connection As New SqlConnection(ConnectionString)
 
-                Dim command As New SqlCommand("alravia_core_publish_GetPendingPublishesDateQualifiedToPublish_sp", connection)
+                Dim command As New SqlCommand("alravia_core_publish_GetPendingPublishesQualifiedToPublish_sp", connection)
                 command.CommandType = CommandType.StoredProcedure
 
                 command.Parameters.Add("@root_id", SqlDbType.Int).Value = root_id
