@@ -6,6 +6,7 @@ command -v mono >/dev/null || need="$need mono-complete"
 command -v fastcgi-mono-server4 >/dev/null || need="$need mono-fastcgi-server4"
 command -v nginx >/dev/null || need="$need nginx-light"
 command -v mariadbd >/dev/null || [ -x /usr/sbin/mariadbd ] || need="$need mariadb-server"
+[ -f /usr/lib/python3/dist-packages/aiosmtpd/__init__.py ] || need="$need python3-aiosmtpd"  # mail server for the tests
 if [ -n "$need" ]; then
   export DEBIAN_FRONTEND=noninteractive
   apt-get update -q

@@ -281,8 +281,8 @@ Namespace BLL
                 ' when you drop to a leaf node and switch to masterpages you are basically taking that masterpage everywhere, instead of choosing another subroot to inherit from
                 ' so when we publish creating that new working pub, we basically have to apply your setmasterpage everywhere
                 ' so the new working pub gets a copy of your publish task
-                If Not currentPub Is Nothing Then
-                    PublishTask.InsertPublishTask(currentPub.publish_id, _
+                If Not newWorkingPub Is Nothing Then
+                    PublishTask.InsertPublishTask(newWorkingPub.publish_id, _
                         publishMasterPageTask.task, _
                         publishMasterPageTask.parameter_list)
                 End If
