@@ -175,4 +175,30 @@ Public Class CoreRulesTests
         Dim probe = DirectCast(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(SortProbe)), SortProbe)
         Assert.Equal(expected, probe.Expression(id))
     End Sub
+
+    <Fact>
+    Public Sub Url_rewrite_encoder_makes_names_safe_for_paths()
+        Assert.Equal("Rock-And-Roll", Alravia.Core.BLL.Node.UrlRewriteVirtualPathEncoder("Rock & Roll"))
+        Assert.Equal("Tales-Of-The-Sea", Alravia.Core.BLL.Node.UrlRewriteVirtualPathEncoder("Tales of the Sea"))
+        Assert.Equal("Jos-Place-v2final", Alravia.Core.BLL.Node.UrlRewriteVirtualPathEncoder("Jo's Place v2.final"))
+        Assert.Equal("a-b-c", Alravia.Core.BLL.Node.UrlRewriteVirtualPathEncoder("a/b\c"))
+    End Sub
+
+    ''' <summary>
+    ''' A top-level node needs no database: its path comes from its slug, else its menu text, and a
+    ''' layout's path goes under /layouts/.
+    ''' </summary>
+    <Fact>
+    Public Sub Rewritten_path_comes_from_slug_or_menu_text()
+        Dim node = DirectCast(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(Alravia.Core.BLL.Node)), Alravia.Core.BLL.Node)
+        node.menu_item_text = "About Us & More!"
+        node.ConstructVirtualPathRewritten(False)
+        Assert.Equal("/about-us-and-more.aspx", node.virtual_path_rewritten)
+        node.slug = "Team"
+        node.ConstructVirtualPathRewritten(False)
+        Assert.Equal("/team.aspx", node.virtual_path_rewritten)
+        node.layout = True
+        node.ConstructVirtualPathRewritten(False)
+        Assert.Equal("/layouts/team.aspx", node.virtual_path_rewritten)
+    End Sub
 End Class

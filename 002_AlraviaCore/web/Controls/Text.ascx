@@ -1,0 +1,2 @@
+<%@ Control Inherits="Alravia.Core.UI.NodeControlBase" %>
+<div class="nodecontrol">Alravia node control</div>

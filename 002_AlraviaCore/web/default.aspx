@@ -1,0 +1,1 @@
+<%@ Page Inherits="Alravia.Core.UI.BasePage" %>
