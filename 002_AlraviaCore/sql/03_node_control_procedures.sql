@@ -633,12 +633,15 @@ BEGIN
 END //
 
 -- The node's controls in the given publish plus the unassociated ones (publish_id NULL);
--- publish_id NULL gives the unassociated ones only. display NULL (left out): any.
+-- publish_id NULL gives the live set: the unassociated ones and those of the website's current
+-- publish (what CopyCurrentPublishNodeControlsToWorkingPublish copies). display NULL (left out): any.
 DROP PROCEDURE IF EXISTS alravia_core_control_GetNodeControlsByNodeID_sp //
 CREATE PROCEDURE alravia_core_control_GetNodeControlsByNodeID_sp(IN node_id INT, IN publish_id INT, IN display TINYINT(1))
 BEGIN
     SELECT c.* FROM alravia_nodecontrol_tbl c
-    WHERE c.node_id = node_id AND (c.publish_id = publish_id OR c.publish_id IS NULL)
+    WHERE c.node_id = node_id AND (c.publish_id = publish_id OR c.publish_id IS NULL
+        OR (publish_id IS NULL AND c.publish_id IN (SELECT p.publish_id FROM alravia_publish_tbl p
+            JOIN alravia_node_tbl n ON n.root_id = p.root_id WHERE n.node_id = node_id AND p.publish_type = 'c')))
       AND (display IS NULL OR c.display = display)
     ORDER BY c.sort_order, c.node_control_id;
 END //

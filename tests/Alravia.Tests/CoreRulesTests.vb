@@ -180,7 +180,7 @@ Public Class CoreRulesTests
     Public Sub Url_rewrite_encoder_makes_names_safe_for_paths()
         Assert.Equal("Rock-And-Roll", Alravia.Core.BLL.Node.UrlRewriteVirtualPathEncoder("Rock & Roll"))
         Assert.Equal("Tales-Of-The-Sea", Alravia.Core.BLL.Node.UrlRewriteVirtualPathEncoder("Tales of the Sea"))
-        Assert.Equal("Jos-Place-v2final", Alravia.Core.BLL.Node.UrlRewriteVirtualPathEncoder("Jo's Place v2.final"))
+        Assert.Equal("Jos-Place-v2.final", Alravia.Core.BLL.Node.UrlRewriteVirtualPathEncoder("Jo's Place v2.final"))
         Assert.Equal("a-b-c", Alravia.Core.BLL.Node.UrlRewriteVirtualPathEncoder("a/b\c"))
     End Sub
 

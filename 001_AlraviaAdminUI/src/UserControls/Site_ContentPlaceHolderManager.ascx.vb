@@ -166,16 +166,15 @@ Partial Public Class Site_ContentPlaceHolderManager
                 obj_node.master_template_id = value
                 refresh_page = True
             Else
-                ' The first existing setmasterpage task is overwritten rather than a second one
+                ' This page's existing setmasterpage task is overwritten rather than a second one
                 ' being queued.
-                Dim publish_task As List(Of PublishTask) = _
-                    PublishTask.GetPublicTasksByTaskName(publish_id, "setmasterpage")
+                Dim publish_task As PublishTask = _
+                    PublishTask.GetPublishTaskByTaskNameAndParameter(publish_id, "setmasterpage", "node_id", obj_node.node_id.ToString)
 
-                If publish_task.Count > 0 Then
-                    publish_task(0).parameter_list = value
-                    publish_task(0).Update()
+                If publish_task IsNot Nothing Then
+                    publish_task.AddParameter("master_template_id", value)
                 Else
-                    PublishTask.InsertPublishTask(publish_id, "setmasterpage", value)
+                    PublishTask.InsertPublishTask_setmasterpage(publish_id, obj_node.node_id, value)
                 End If
             End If
         ElseIf lhddl.CommandArgument = "theme" Then

@@ -541,16 +541,15 @@ Public Class Node
 #Region "Virtual Path Methods"
 
     ''' <summary>
-    ''' Makes a name safe for a URL or file name, in the same steps as the provider's
-    ''' SafeSEODirectoryName: "&amp;" becomes "And", apostrophes and dots go, commas become
-    ''' hyphens, slashes spaces, and spaces hyphens. "Rock &amp; Roll" gives "Rock-And-Roll". value
-    ''' must not be Nothing.
+    ''' Makes a name safe for a URL or file name, in the steps of the provider's
+    ''' SafeSEODirectoryName but keeping dots, so that file names keep their extensions: "&amp;"
+    ''' becomes "And", apostrophes go, commas become hyphens, slashes spaces, and spaces hyphens.
+    ''' "Rock &amp; Roll" gives "Rock-And-Roll". value must not be Nothing.
     ''' </summary>
     Public Shared Function UrlRewriteVirtualPathEncoder(ByVal value As String) As String
         Return value.Replace("&", "And") _
             .Replace("'", "") _
             .Replace(",", "-") _
-            .Replace(".", "") _
             .Replace("/", " ") _
             .Replace("\", " ") _
             .Replace(" of ", " Of ") _
