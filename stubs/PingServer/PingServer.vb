@@ -1,8 +1,9 @@
 ' STAND-IN, not part of the product: it stands in for the remote weblogs and ping services that
 ' Core's Ping.PingManager, Ping.Trackback, Ping.Pingback and BLL.PingService reach on the web.
 ' One HttpListener on 127.0.0.1:<port> serves
-'   GET  /post      a weblog page naming its trackback URL (trackback:ping="...") and its pingback
-'                   server (X-Pingback header and <link rel="pingback">)
+'   GET  /post      a weblog page naming its trackback URL (trackback:ping="...": the one given as
+'                   ?trackback=, else its own /trackback) and its pingback server (X-Pingback
+'                   header and <link rel="pingback">)
 '   GET  /plain     a weblog page naming only its pingback server (X-Pingback header)
 '   POST /trackback a trackback receiver: answers <response><error>0</error></response>
 '   POST /RPC2      an XML-RPC server for pingback.ping and weblogUpdates.ping
@@ -84,7 +85,7 @@ Public Class PingServer
                 ctx.Response.AddHeader("X-Pingback", rpc)
                 Write(ctx.Response, "<html><head><title>A post</title><link rel=""pingback"" href=""" & rpc & """ /></head><body>" &
                       "<!-- <rdf:RDF xmlns:rdf=""http://www.w3.org/1999/02/22-rdf-syntax-ns#"" xmlns:trackback=""http://madskills.com/public/xml/rss/module/trackback/"">" &
-                      "<rdf:Description rdf:about=""" & Url & "post"" trackback:ping=""" & Url & "trackback"" /></rdf:RDF> --><p>A post.</p></body></html>", "text/html")
+                      "<rdf:Description rdf:about=""" & Url & "post"" trackback:ping=""" & If(ctx.Request.QueryString("trackback"), Url & "trackback") & """ /></rdf:RDF> --><p>A post.</p></body></html>", "text/html")
             Case "/plain"
                 ctx.Response.AddHeader("X-Pingback", rpc)
                 Write(ctx.Response, "<html><body><p>A post without trackback.</p></body></html>", "text/html")

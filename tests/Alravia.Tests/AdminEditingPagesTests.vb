@@ -8,16 +8,14 @@ Imports Xunit
 ''' through Host/LayoutEditor.aspx (which also makes the "Home" page).
 ''' </summary>
 Public Class EditingSite
+    Implements IDisposable
     Public ReadOnly Web As New Http()
+    Public ReadOnly WebRoot As String = FindWebRoot()
     Public ReadOnly Domain As String = "ed" & DateTime.Now.Ticks.ToString() & ".test"
     Public RootId, Master1, Master2, ThemeId, ControlId, GroupId, LayoutId, HomeId As Integer
 
     Public Sub New()
-        Dim root As String = AppDomain.CurrentDomain.BaseDirectory
-        While Not Directory.Exists(Path.Combine(root, "webroot"))
-            root = Path.GetDirectoryName(root.TrimEnd("/"c))
-        End While
-        root = Path.Combine(root, "webroot")
+        Dim root As String = WebRoot
         For Each d In {"Masters", "Controls", "App_Themes/EdTheme"}
             Directory.CreateDirectory(Path.Combine(root, d))
         Next
@@ -48,6 +46,23 @@ Public Class EditingSite
         HomeId = Sql("SELECT default_node_id FROM alravia_root_tbl WHERE root_id=" & RootId)
         Post(Web.Get("/Admin/Host/LayoutEditor.aspx?node=" & LayoutId), "lb_add", "ddl_cph", "main", "ctl_cphmanager$txt_name", "Layout box", "ddl_control", CStr(ControlId))
     End Sub
+
+    ''' <summary>Removes the files written above, and the manifest the site made for EdTheme.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each f In {"Masters/edtest1.master", "Masters/edtest2.master", "Controls/edtest.ascx", "App_Data/ThemeManifests/EdTheme_theme.manifest"}
+            File.Delete(Path.Combine(WebRoot, f))
+        Next
+        Directory.Delete(Path.Combine(WebRoot, "App_Themes", "EdTheme"), True)
+    End Sub
+
+    ''' <summary>The served web root: the folder webroot above the tests' own folder.</summary>
+    Public Shared Function FindWebRoot() As String
+        Dim root As String = AppDomain.CurrentDomain.BaseDirectory
+        While Not Directory.Exists(Path.Combine(root, "webroot"))
+            root = Path.GetDirectoryName(root.TrimEnd("/"c))
+        End While
+        Return Path.Combine(root, "webroot")
+    End Function
 
     Public Shared Function Sql(ByVal q As String) As String
         Dim p As New Process()

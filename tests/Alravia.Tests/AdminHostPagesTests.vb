@@ -14,11 +14,7 @@ Public Class HostPagesSite
     Public ReadOnly RootId As Integer
 
     Public Sub New()
-        WebRoot = AppDomain.CurrentDomain.BaseDirectory
-        While Not Directory.Exists(Path.Combine(WebRoot, "webroot"))
-            WebRoot = Path.GetDirectoryName(WebRoot.TrimEnd("/"c))
-        End While
-        WebRoot = Path.Combine(WebRoot, "webroot")
+        WebRoot = EditingSite.FindWebRoot()
         RootId = Sql("INSERT INTO alravia_root_tbl (name) VALUES ('" & Tag & "'); SELECT LAST_INSERT_ID();")
         Sql("INSERT INTO alravia_domain_tbl (root_id, domain_name, primary_domain) VALUES (" & RootId & ",'" & Tag & ".test',1)")
         ' Without any default website the admin has none to open on; then this one is made the default.
@@ -149,6 +145,9 @@ Public Class AdminHostPagesTests
         p = HostPagesSite.Post(own, p, "lht_name>Save", "lht_name$txt", name)
         p = HostPagesSite.Post(own, p, "lht_description>Save", "lht_description$txt", "About it")
         Assert.Equal(name & "|About it", Q("SELECT CONCAT(name,'|',description) FROM alravia_root_tbl WHERE root_id=" & id))
+        ' Saved again as the browser shows it, the multi-line description stays as it was.
+        p = HostPagesSite.Post(own, p, "lht_description>Save")
+        Assert.Equal("About it", Q("SELECT description FROM alravia_root_tbl WHERE root_id=" & id))
         p = HostPagesSite.Post(own, p, "lb_add", "txt_domainname", "http://a." & name & ".test")
         p = HostPagesSite.Post(own, p, "lb_add", "txt_domainname", "b." & name & ".test")
         Assert.Equal("a." & name & ".test", Q("SELECT domain_name FROM alravia_domain_tbl WHERE root_id=" & id & " ORDER BY domain_id LIMIT 1"))

@@ -86,6 +86,7 @@ Public Class PublicCallsTests
     Public Class Probe
         Public Server As String
         Public Source As String = "http://127.0.0.1/post-" & Guid.NewGuid().ToString("N") & ".aspx"
+        Public Unreachable As String = "http://127.0.0.1:" & FreePort() & "/trackback"
         Public Action As Action(Of Probe)
         Public Sub Run()
             Action(Me)
@@ -115,35 +116,38 @@ Public Class PublicCallsTests
     End Sub
 
     ''' <summary>
-    ''' Runs PingManager.Send on content linking a page that names a trackback URL (/post) and one
-    ''' that names none (/plain); gives what the stand-in received for that source.
+    ''' Runs PingManager.Send on content linking a page that names a trackback URL (/post), one
+    ''' that names a trackback receiver that does not answer, and one that names none (/plain);
+    ''' gives what the stand-in received for that source.
     ''' </summary>
-    Private Shared Function SendPings(ByVal run As Action(Of Action), ByRef source As String) As String()
+    Private Shared Function SendPings(ByVal run As Action(Of Action), ByRef source As String, ByRef unreachablePost As String) As String()
         Dim p As New Probe With {.Server = Stub.pings.Url, .Action = AddressOf PingManagerInApp}
         run(AddressOf p.Run)
         source = p.Source
+        unreachablePost = Stub.pings.Url & "post?trackback=" & p.Unreachable
         Return Stub.pings.Received.Where(Function(l) l.Contains(p.Source.Substring(17, 37))).ToArray()
     End Function
 
     Public Shared Sub PingManagerInApp(ByVal p As Probe)
         AsTester()
-        PingManager.Send("My title", "See <a href=""" & p.Server & "post"">this</a> and " & p.Server & "plain too.", New Uri(p.Source), "My blog")
+        PingManager.Send("My title", "See <a href=""" & p.Server & "post"">this</a>, " & p.Server & "post?trackback=" & p.Unreachable & " and " & p.Server & "plain too.", New Uri(p.Source), "My blog")
     End Sub
 
     <Fact>
     Public Sub PingManager_sends_a_trackback_where_the_page_names_one_else_a_pingback()
-        Dim source As String = Nothing
-        Dim received As String() = SendPings(AddressOf HostedApp.Run, source)
+        Dim source As String = Nothing, unreachablePost As String = Nothing
+        Dim received As String() = SendPings(AddressOf HostedApp.Run, source, unreachablePost)
         Assert.Equal(New String() {
             "trackback title=My+title&url=" & HttpUtility.UrlEncode(source) & "&excerpt=My+title&blog_name=My+blog",
+            "pingback.ping " & source & " " & unreachablePost,
             "pingback.ping " & source & " " & Stub.pings.Url & "plain"}, received)
     End Sub
 
     <Fact>
     Public Sub PingManager_with_trackback_not_exposed_sends_pingbacks()
-        Dim source As String = Nothing
-        Dim received As String() = SendPings(AddressOf RunWithMailAndLogs, source)
-        Assert.Equal(New String() {"pingback.ping " & source & " " & Stub.pings.Url & "post", "pingback.ping " & source & " " & Stub.pings.Url & "plain"}, received)
+        Dim source As String = Nothing, unreachablePost As String = Nothing
+        Dim received As String() = SendPings(AddressOf RunWithMailAndLogs, source, unreachablePost)
+        Assert.Equal(New String() {"pingback.ping " & source & " " & Stub.pings.Url & "post", "pingback.ping " & source & " " & unreachablePost, "pingback.ping " & source & " " & Stub.pings.Url & "plain"}, received)
     End Sub
 
     ''' <summary>

@@ -157,6 +157,21 @@ Public Class SiteTests
         Assert.DoesNotContain("print.css", a.Body)
         Assert.Equal("gzip", web.Get(url, Header("Accept-Encoding", "gzip")).Headers("Content-Encoding"))
         Assert.Equal(304, web.Get(url, Header("If-None-Match", a.Headers("ETag"))).Status)
+
+        ' The link of a page in the website's second theme answers that theme's sheets, not the home page's.
+        Dim theme As String = "Second" & site.Run
+        Dim folder As String = IO.Path.Combine(EditingSite.FindWebRoot(), "App_Themes", theme)
+        Dim manifest As String = IO.Path.Combine(EditingSite.FindWebRoot(), "App_Data", "ThemeManifests", theme & "_theme.manifest")
+        IO.Directory.CreateDirectory(folder)
+        Try
+            IO.File.WriteAllText(IO.Path.Combine(folder, "second.css"), ".second{}")
+            IO.File.WriteAllText(manifest, "<stylesheets theme=""" & theme & """ bundle=""True"" compress=""False"" removewhitespace=""False""><group test=""none"" key=""none""><stylesheet href=""~/App_Themes/" & theme & "/second.css"" /></group></stylesheets>")
+            PublicSite.Sql("INSERT INTO alravia_theme_tbl (root_id, name) VALUES (@r, @n)", "@r", site.RootId, "@n", theme)
+            Assert.Contains(".second{}", web.Get("/App_Themes/" & theme & "/css.axd?theme=" & theme & "&cond=none").Body)
+        Finally
+            IO.Directory.Delete(folder, True)
+            IO.File.Delete(manifest)
+        End Try
     End Sub
 
     <Fact>

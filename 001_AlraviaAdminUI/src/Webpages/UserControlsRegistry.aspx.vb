@@ -165,6 +165,8 @@ Namespace Webpages
             End If
             rc.Update()
 
+            ddl_ascx_editor.Items.Clear()
+            If ddl_dir.SelectedValue = ddl_dir_editor.SelectedValue Then ddl_ascx.Items.Clear()
             BindPage()
         End Sub
 
@@ -172,6 +174,8 @@ Namespace Webpages
             Dim dwiz As CommitWizard = DirectCast(sender, CommitWizard)
             Dim retval As Integer = CInt(dwiz.CommandArgument)
             RegisteredControl.DeleteControl(CInt(retval))
+            ddl_ascx_editor.Items.Clear()
+            If ddl_dir.SelectedValue = ddl_dir_editor.SelectedValue Then ddl_ascx.Items.Clear()
             BindPage()
         End Sub
 

@@ -21,7 +21,8 @@ Namespace HttpHandlers
 
         ''' <summary>
         ''' Uses the admin theme when the request path lies under its App_Themes folder, otherwise
-        ''' the current node's theme. With no theme, nothing is written at all.
+        ''' the site's theme that "theme" names, else the current node's theme. With no theme,
+        ''' nothing is written at all.
         ''' </summary>
         Public Sub ProcessRequest(ByVal context As HttpContext) Implements IHttpHandler.ProcessRequest
 
@@ -30,7 +31,7 @@ Namespace HttpHandlers
             Dim theme As Alravia.Core.BLL.Theme = Nothing
             If (Not String.IsNullOrEmpty(theme_name) AndAlso context.Request.AppRelativeCurrentExecutionFilePath.Contains("~/App_Themes/" + theme_name)) Then
                 theme = New BLL.Theme(0, 0, CoreSettings.GetSetting("ADMIN_Theme"), Nothing, Nothing, Nothing)
-            Else
+            ElseIf Not BLL.Theme.GetThemesDictionary(Alravia.Core.UI.Groove.site_root.root_id).TryGetValue(If(context.Request.QueryString("theme"), String.Empty), theme) Then
                 theme = Alravia.Core.UI.Groove.site_current_node.theme
             End If
 

@@ -26,13 +26,13 @@ Public Class Trackback
         ' 10000 milliseconds, so each target gets at most ten seconds to answer.
         request.Timeout = 10000
 
-        Using writer = New StreamWriter(request.GetRequestStream())
-            writer.Write(message.ToString())
-        End Using
-
         Dim success As Boolean = False
         Dim response As HttpWebResponse = Nothing
         Try
+            Using writer = New StreamWriter(request.GetRequestStream())
+                writer.Write(message.ToString())
+            End Using
+
             response = DirectCast(request.GetResponse(), HttpWebResponse)
             Dim responseText As String = String.Empty
 

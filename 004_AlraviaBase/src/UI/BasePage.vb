@@ -28,7 +28,7 @@ Public MustInherit Class BasePage
             End If
         Next
         Dim sw As New System.IO.StringWriter()
-        Dim htmlwr As New HtmlTextWriter(sw)
+        Dim htmlwr As New HtmlTextWriter(sw, String.Empty)
         ' Renders into a buffer so the markup can be edited as a string before it is sent.
         MyBase.Render(htmlwr)
         Dim html As String = sw.ToString()

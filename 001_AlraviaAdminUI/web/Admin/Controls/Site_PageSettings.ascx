@@ -65,7 +65,7 @@
                 </ItemTemplate>
             </asp:Repeater>
             </ul>
-            <alc:LabelHiddenTextbox ID="lht_add_tag" runat="server" label="Add tags (comma separated)" />
+            <alc:LabelHiddenTextbox ID="lht_add_tag" runat="server" label="Add tags (space separated)" />
         </div>
     </ContentTemplate>
 </asp:UpdatePanel>

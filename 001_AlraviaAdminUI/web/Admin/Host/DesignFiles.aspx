@@ -28,7 +28,7 @@
                     <HeaderTemplate><ul class="mastertemplates"></HeaderTemplate>
                     <ItemTemplate>
                         <li>
-                            <alc:LabelHiddenTextbox ID="lht_alias" runat="server" OnClick="lht_alias_Click" />
+                            <alc:LabelHiddenTextbox ID="lht_alias" runat="server" validate="true" ErrorMessage="Enter an alias" OnClick="lht_alias_Click" />
                             <asp:Literal ID="lit_master_virtual_path" runat="server" />
                             <alc:CommitWizard ID="dwiz" runat="server" start_text="Delete" commit_text="Delete template" message="The master template will be unregistered." Causesvalidation="false" OnClick="dwiz_Click" />
                         </li>
