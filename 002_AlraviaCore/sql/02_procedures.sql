@@ -761,7 +761,7 @@ END //
 
 DROP PROCEDURE IF EXISTS alravia_core_publish_UpdatePublishTask_sp //
 CREATE PROCEDURE alravia_core_publish_UpdatePublishTask_sp(IN publish_task_id INT, IN publish_id INT,
-    IN task VARCHAR(50), IN parameter_list VARCHAR(1000), IN last_modified_by VARCHAR(50))
+    IN task VARCHAR(100), IN parameter_list VARCHAR(1000), IN last_modified_by VARCHAR(50))
 BEGIN
     UPDATE alravia_publishtask_tbl t SET t.publish_id = publish_id, t.task = IFNULL(task, ''),
         t.parameter_list = parameter_list,
@@ -800,7 +800,7 @@ END //
 
 -- uri is 50 characters here (255 on insert), as the caller sizes it.
 DROP PROCEDURE IF EXISTS alravia_core_pingservice_UpdatePingService_sp //
-CREATE PROCEDURE alravia_core_pingservice_UpdatePingService_sp(IN ping_service_id INT, IN uri VARCHAR(50),
+CREATE PROCEDURE alravia_core_pingservice_UpdatePingService_sp(IN ping_service_id INT, IN uri VARCHAR(255),
     IN last_modified_by VARCHAR(50))
 BEGIN
     UPDATE alravia_pingservice_tbl s SET s.uri = uri,

@@ -185,6 +185,23 @@ Public Class CoreRulesTests
     End Sub
 
     ''' <summary>
+    ''' The admin's copy of the query string leaves out node and permid, in any case, and keeps a
+    ''' bare value.
+    ''' </summary>
+    <Fact>
+    Public Sub Admin_query_string_drops_node_and_permid()
+        HostedApp.Run(AddressOf AdminQueryStringInApp)
+    End Sub
+
+    Public Shared Sub AdminQueryStringInApp()
+        HttpContext.Current = New HttpContext(New HttpRequest("", "http://127.0.0.1/a.aspx", "bare&Node=5&permid=2&b=1"), New HttpResponse(New IO.StringWriter()))
+        Dim query As Specialized.NameValueCollection = Alravia.Core.UI.Groove.QueryString
+        Assert.Equal(2, query.Count)
+        Assert.Equal("bare", query.Get(CStr(Nothing)))
+        Assert.Equal("1", query("b"))
+    End Sub
+
+    ''' <summary>
     ''' A top-level node needs no database: its path comes from its slug, else its menu text, and a
     ''' layout's path goes under /layouts/.
     ''' </summary>

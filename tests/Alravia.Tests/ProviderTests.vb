@@ -1,5 +1,6 @@
 Imports Xunit
 Imports Alravia.Core.DAL
+Imports BLL = Alravia.Core.BLL
 
 ''' <summary>
 ''' The Sql providers through CoreProvider, on the MariaDB database that scripts/db.sh loads: each
@@ -71,6 +72,12 @@ Public Class ProviderTests
         Assert.False(domains.DeleteDomain(domain_id))
         Assert.Null(domains.GetDomainByID(domain_id))
         Assert.True(domains.DeleteDomainByRootID(root_id))
+        ' Through the business layer, a deleted primary domain leaves the cache too.
+        PublicCallsTests.AsTester()
+        domain_id = BLL.Domain.InsertDomain(root_id, name, True)
+        Assert.Equal(domain_id, BLL.Domain.GetPrimaryDomain(root_id).domain_id)
+        Assert.True(BLL.Domain.DeleteDomain(domain_id))
+        Assert.Null(BLL.Domain.GetPrimaryDomain(root_id))
 
         Assert.True(roots.DeleteRoot(root_id))
         Assert.Null(roots.GetRoot(root_id))
@@ -350,6 +357,18 @@ Public Class ProviderTests
             Assert.Equal("<p>2</p>", controls.GetNodeControlHtml(main_id).content_html)
             Assert.True(controls.DeleteNodeControlHtml(main_id))
 
+            ' Through the business layer: the display overload filters on display, a setting reads
+            ' back its fraction, and Update keeps the replicate flag and refreshes the dictionary.
+            PublicCallsTests.AsTester()
+            Assert.Equal({side_id}, BLL.NodeControl.GetNodeControlsByNodeID(node_id, False).Select(Function(n) n.node_control_id))
+            Dim width As BLL.ControlSetting = BLL.ControlSetting.GetControlSetting(BLL.ControlSetting.InsertControlSetting(main_id, "Width", "2.5", False))
+            Assert.Equal(2.5, New SettingsProbe With {.node_control_id = main_id}.GetSettingAsDouble("Width"))
+            width.value = "3"
+            Assert.True(width.Update())
+            Assert.False(controls.GetControlSetting(width.node_control_setting_id).always_replicate_on_publish)
+            Assert.Equal("3", BLL.ControlSetting.GetControlSettingsDictionary(main_id)("Width").value)
+            Assert.True(controls.DeleteControlSetting(width.node_control_setting_id))
+
             Assert.True(controls.DeleteNodeControl(side_id))
             Assert.False(controls.DeleteNodeControl(side_id))
             Assert.True(controls.DeleteNodeControl(main_id))
@@ -359,6 +378,10 @@ Public Class ProviderTests
             DropRoot(root_id)
         End Try
     End Sub
+
+    Private Class SettingsProbe
+        Inherits Alravia.Core.UI.NodeControlBase
+    End Class
 
     <Fact>
     Public Sub ControlTypesInsertUpdateDelete()
@@ -400,6 +423,16 @@ Public Class ProviderTests
             Assert.False(themes.DeleteTheme(theme_id))
             Assert.True(themes.DeleteThemeByRootID(root_id))
 
+            ' A saved stylesheet is what the next reader gets, not the cached text.
+            PublicCallsTests.AsTester()
+            Dim href As String = "~/App_Themes/r" & root_id & "/site.css"
+            IO.Directory.CreateDirectory(System.Web.HttpContext.Current.Server.MapPath("~/App_Themes/r" & root_id))
+            IO.File.WriteAllText(System.Web.HttpContext.Current.Server.MapPath(href), "a{}")
+            Assert.Equal("a{}", New BLL.ThemeCSSStyleSheet(href).contents)
+            Dim sheet As New BLL.ThemeCSSStyleSheet(href) With {.contents = "b{}"}
+            Assert.True(sheet.Save())
+            Assert.Equal("b{}", New BLL.ThemeCSSStyleSheet(href).contents)
+
             Dim master_id As Integer = masters.InsertMasterTemplate(New MasterTemplateDetails(0, root_id, "Main", "~/m.master", T, T, "test"))
             Dim master As MasterTemplateDetails = masters.GetMasterTemplate(master_id)
             master.master_virtual_path = "~/n.master"
@@ -431,6 +464,13 @@ Public Class ProviderTests
             Assert.Empty(groups.GetGroupsAvailableToNodeID(root_id, node_id))
             Assert.Equal({node_id}, Ids(CoreProvider.Node().GetNodesByGroupID(group_id, True)))
             Assert.True(groups.DeleteNodeFromAllGroups(node_id))
+            ' From two groups, then from none.
+            Dim second_id As Integer = groups.InsertGroup(New GroupDetails(0, root_id, "Writers", "d", T, T, "test"))
+            Assert.True(groups.InsertNodeIntoGroup(node_id, group_id, "test"))
+            Assert.True(groups.InsertNodeIntoGroup(node_id, second_id, "test"))
+            Assert.True(groups.DeleteNodeFromAllGroups(node_id))
+            Assert.True(groups.DeleteNodeFromAllGroups(node_id))
+            Assert.True(groups.DeleteGroup(second_id))
             Assert.False(groups.DeleteNodeFromGroup(node_id, group_id))
             Dim group As GroupDetails = groups.GetGroup(group_id)
             group.Description = "e"
@@ -496,8 +536,10 @@ Public Class ProviderTests
             Assert.Equal(second_id, Assert.Single(publishes.GetPublicTasksByTaskName(id, "setnodetoarchived")).publish_task_id)
             Dim task As PublishTaskDetails = publishes.GetPublishTask(task_id)
             task.parameter_list = "4"
+            task.task = "setmasterpage" & New String("x"c, 60)
             Assert.True(publishes.UpdatePublishTask(task))
             Assert.Equal("4", publishes.GetPublishTask(task_id).parameter_list)
+            Assert.Equal(task.task, publishes.GetPublishTask(task_id).task)
             Assert.True(publishes.DeletePublishTask(task_id))
             Assert.Null(publishes.GetPublishTask(task_id))
 
@@ -524,9 +566,9 @@ Public Class ProviderTests
         Dim id As Integer = pings.InsertPingService(New PingServiceDetails(0, "http://127.0.0.1/ping", T, T, "test"))
         Dim ping As PingServiceDetails = pings.GetPingService(id)
         Assert.Equal("http://127.0.0.1/ping", ping.uri)
-        ping.uri = "http://127.0.0.1/rpc"
+        ping.uri = "http://127.0.0.1/rpc/" & New String("x"c, 60)
         Assert.True(pings.UpdatePingService(ping))
-        Assert.Contains(pings.GetPingServices(), Function(p) p.uri = "http://127.0.0.1/rpc")
+        Assert.Contains(pings.GetPingServices(), Function(p) p.uri = ping.uri)
         Assert.True(pings.DeletePingService(id))
         Assert.Null(pings.GetPingService(id))
         Assert.False(pings.DeletePingService(id))
@@ -546,6 +588,21 @@ Public Class ProviderTests
         Assert.Equal(1, nodes.GetNodeType(1).node_type_id)
         Assert.NotEmpty(nodes.GetNodeTypes())
         Assert.Equal(8, nodes.GetChildNodeSortOrders().Count)
+
+        ' A name is looked up among the components of the root asked for.
+        Dim roots As Integer() = {NewRoot(), NewRoot()}
+        Try
+            For Each r As Integer In roots
+                PublicSite.Sql("INSERT INTO alravia_component_tbl (component_id, root_id, name) VALUES (@i, @r, 'Twin')", "@i", r + 100000, "@r", r)
+            Next
+            Assert.Equal(roots(0) + 100000, BLL.Component.GetComponentByName("Twin", roots(0)).component_id)
+            Assert.Equal(roots(1) + 100000, BLL.Component.GetComponentByName("Twin", roots(1)).component_id)
+        Finally
+            For Each r As Integer In roots
+                PublicSite.Sql("DELETE FROM alravia_component_tbl WHERE root_id = @r", "@r", r)
+                DropRoot(r)
+            Next
+        End Try
     End Sub
 
 End Class

@@ -64,7 +64,7 @@ Public Class PublicCallsTests
     ''' <summary>
     ''' In the application: a request from 127.0.0.1 by the signed-in user "tester", with a session.
     ''' </summary>
-    Private Shared Sub AsTester()
+    Friend Shared Sub AsTester()
         Dim ctx As New HttpContext(New SimpleWorkerRequest("default.aspx", "", New StringWriter()))
         ctx.User = New GenericPrincipal(New GenericIdentity("tester"), New String() {})
         SessionStateUtility.AddHttpSessionStateToContext(ctx, New HttpSessionStateContainer("tester", New SessionStateItemCollection(),
@@ -103,7 +103,9 @@ Public Class PublicCallsTests
         Dim ids As Integer() = {PingService.InsertPingService(p.Server & "RPC2"), PingService.InsertPingService(p.Server & "RPC2?second")}
         Try
             Dim url As New Uri(p.Source)
+            Assert.False(PingService.HasBeenPinged(url))
             PingService.Send(url)
+            Assert.True(PingService.HasBeenPinged(url))
             PingService.Send(url)
             Dim line As String = "weblogUpdates.ping " & Root.GetAdminInitialRoot().name & " " & p.Source
             Assert.Equal(New String() {line, line}, RemoteAPI.GetRESTQueryResults(p.Server & "received").Split(ControlChars.Lf).Where(Function(l) l.Contains(p.Source)).ToArray())

@@ -164,10 +164,11 @@ Public Class SiteTests
         Dim manifest As String = IO.Path.Combine(EditingSite.FindWebRoot(), "App_Data", "ThemeManifests", theme & "_theme.manifest")
         IO.Directory.CreateDirectory(folder)
         Try
-            IO.File.WriteAllText(IO.Path.Combine(folder, "second.css"), ".second{}")
-            IO.File.WriteAllText(manifest, "<stylesheets theme=""" & theme & """ bundle=""True"" compress=""False"" removewhitespace=""False""><group test=""none"" key=""none""><stylesheet href=""~/App_Themes/" & theme & "/second.css"" /></group></stylesheets>")
+            IO.File.WriteAllText(IO.Path.Combine(folder, "second.css"), ".second{background: url(a.png?v=2); }")
+            IO.File.WriteAllText(manifest, "<stylesheets theme=""" & theme & """ bundle=""True"" compress=""False"" removewhitespace=""True""><group test=""none"" key=""none""><stylesheet href=""~/App_Themes/" & theme & "/second.css"" /></group></stylesheets>")
             PublicSite.Sql("INSERT INTO alravia_theme_tbl (root_id, name) VALUES (@r, @n)", "@r", site.RootId, "@n", theme)
-            Assert.Contains(".second{}", web.Get("/App_Themes/" & theme & "/css.axd?theme=" & theme & "&cond=none").Body)
+            ' Whitespace removal keeps a query string in a URL.
+            Assert.Contains(".second{background:url(a.png?v=2)}", web.Get("/App_Themes/" & theme & "/css.axd?theme=" & theme & "&cond=none").Body)
         Finally
             IO.Directory.Delete(folder, True)
             IO.File.Delete(manifest)

@@ -92,10 +92,10 @@ Namespace BLL
             name = name.ToLower().Trim()
 
             ' Create a cacheKey
-            Dim cacheKey As String = "component_component_name_" & name
+            Dim cacheKey As String = "component_component_name_" & root_id.ToString() & "_" & name
 
-            ' Lowercasing and trimming shape the cache key: " News " and "news" both use
-            ' "component_component_name_news". A Nothing name throws on ToLower. The comparison
+            ' Lowercasing and trimming shape the cache key: " News " and "news" in root 0 both use
+            ' "component_component_name_0_news". A Nothing name throws on ToLower. The comparison
             ' below ignores case on its own.
             Dim result As Component = Nothing
 

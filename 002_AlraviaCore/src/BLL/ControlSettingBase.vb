@@ -135,9 +135,7 @@ Namespace BLL
         ''' </summary>
         ''' <returns>True if the update is successful, False otherwise.</returns>
         Public Function Update() As Boolean
-            ' always_replicate_on_publish is not passed, so the call writes the default True
-            ' whatever this instance holds.
-            Return UpdateControlSetting(node_control_setting_id, node_control_id, property_name, value)
+            Return UpdateControlSetting(node_control_setting_id, node_control_id, property_name, value, always_replicate_on_publish)
         End Function
 
         ''' <summary>
@@ -213,11 +211,12 @@ Namespace BLL
 
             'purge all
             PurgeCacheItems("controlsetting_controlsettings_node_" & node_control_id.ToString)
+            PurgeCacheItems("controlsetting_controlsettings_node_dictionary_" & node_control_id.ToString)
             'purge this item
             PurgeCacheItems("controlsetting_controlsetting_" & node_control_setting_id.ToString)
 
-            ' Purges the list key of this node control and the key of this setting. The purge runs
-            ' whether or not the save succeeded.
+            ' Purges the list and dictionary keys of this node control and the key of this
+            ' setting. The purge runs whether or not the save succeeded.
             Return itemSaved
         End Function
 

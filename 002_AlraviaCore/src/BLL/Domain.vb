@@ -177,9 +177,10 @@ Namespace BLL
 			Dim e As New Alravia.Base.RecordDeletedEvent("Domain", domain_id, Nothing)
 			e.Raise()
 
-			' These clear the list keys and the key for this domain id.
+			' These clear the list keys, the key for this domain id and the primary-domain keys.
 			BizObject.PurgeCacheItems("domain_domains")
 			BizObject.PurgeCacheItems("domain_domain_" & domain_id.ToString)
+			BizObject.PurgeCacheItems("domain_domain_primary_")
 
 			Return Count
 		End Function

@@ -269,6 +269,7 @@ Namespace BLL
 			Dim affected As Boolean = CoreProvider.MasterTemplate.UpdateMasterTemplate(New MasterTemplateDetails(master_template_id, root_id, name, master_virtual_path, Nothing, Date.Now, BizObject.CurrentUserName))
 
 			BizObject.PurgeCacheItems("mastertemplate_mastertemplate")
+			BizObject.PurgeCacheItems("masterlayout_" & master_template_id.ToString)
 			Return affected
 		End Function
 

@@ -85,11 +85,7 @@ Namespace BLL
             If ControlBase.ProviderSettings().EnableCaching = True And Not BizObject.Cache(cacheKey) Is Nothing Then
                 retval = DirectCast(BizObject.Cache(cacheKey), Generic.List(Of NodeControl))
             Else
-                ' CInt maps True to -1 and False to 0, and that number goes to the provider in the
-                ' publish_id position. False therefore asks the provider the same as
-                ' GetNodeControlsByNodeID(node_id, 0), but the result is cached under a separate
-                ' key.
-                retval = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByNodeID(node_id, CInt(display)))
+                retval = GetNodeControlCollectionFromNodeControlDetailsList(CoreProvider.Control().GetNodeControlsByNodeID(node_id, 0, display))
                 ControlBase.CacheData(cacheKey, retval)
             End If
             Return retval

@@ -43,9 +43,10 @@ Namespace BLL
                 ' "Or" evaluates both sides, so the cache is read even when caching is off.
                 If Not ProviderSettings.EnableCaching Or BizObject.Cache(cacheKey) Is Nothing Then
                     Execute(item.uri, url)
-                    ' The marker is written whether or not the ping succeeded, because Execute
+                    ' The markers are written whether or not the ping succeeded, because Execute
                     ' never throws.
                     CacheData(cacheKey, "Already Pinged")
+                    CacheData("pingservice_pingservice_ping_" & url.ToString, "Already Pinged")
                 End If
             Next
         End Sub
@@ -73,8 +74,8 @@ Namespace BLL
         End Sub
 
         Public Shared Function HasBeenPinged(ByVal url As Uri) As Boolean
-            Dim cacheKey As String = "pingservice_ping_" & url.ToString
-            Return BizObject.Cache(cacheKey) Is Nothing
+            Dim cacheKey As String = "pingservice_pingservice_ping_" & url.ToString
+            Return BizObject.Cache(cacheKey) IsNot Nothing
         End Function
 
 #End Region

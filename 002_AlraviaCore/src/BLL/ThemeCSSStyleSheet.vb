@@ -56,11 +56,12 @@ Namespace BLL
             End If
         End Function
         ''' <summary>
-        ''' Writes the file only after contents has been assigned. Otherwise it returns True without
-        ''' touching the disk.
+        ''' Writes the file only after contents has been assigned, and drops the cached copy.
+        ''' Otherwise it returns True without touching the disk.
         ''' </summary>
         Public Function Save() As Boolean
             If _state = content_state.changed Then
+                PurgeCacheItems("alravia_manifest_theme_file_" + href.Replace("~", String.Empty).Replace("/", String.Empty))
                 Return Groove.WriteTextFileContents(path, contents())
             Else
                 Return True

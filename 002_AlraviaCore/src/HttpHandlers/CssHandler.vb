@@ -165,7 +165,6 @@ Namespace HttpHandlers
             body = body.Replace("," & ChrW(32), ",")
             body = body.Replace(";" & ChrW(32), ";")
             body = body.Replace(";}", "}")
-            body = body.Replace("?", String.Empty)
 
             body = System.Text.RegularExpressions.Regex.Replace(body, _
                 "(?<=[>])\s{2,}(?=[<])|(?<=[>])\s{2,}(?=&nbsp;)|(?<=&ndsp;)\s{2,}(?=[<])", String.Empty)

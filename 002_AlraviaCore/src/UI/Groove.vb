@@ -386,7 +386,7 @@ Namespace UI
                 Dim req As System.Net.HttpWebRequest = System.Net.WebRequest.Create(url)
                 req.Headers("Accept-Encoding") = "gzip"
                 req.Headers("Accept-Language") = "en-us"
-                req.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
+                req.UseDefaultCredentials = False
                 ' The gzip body is decompressed before it is read. The reader then decodes it as
                 ' UTF-8 unless a byte order mark says otherwise.
                 req.AutomaticDecompression = System.Net.DecompressionMethods.GZip
@@ -577,7 +577,7 @@ Namespace UI
                 Dim resultCollection As New Specialized.NameValueCollection
                 Dim keyItem As String = String.Empty
                 For Each keyItem In valueCollection.Keys
-                    If String.Equals("node", keyItem.ToLower) = False And String.Equals("permid", keyItem.ToLower) = False Then
+                    If String.Equals("node", keyItem, StringComparison.OrdinalIgnoreCase) = False And String.Equals("permid", keyItem, StringComparison.OrdinalIgnoreCase) = False Then
                         resultCollection.Add(keyItem, valueCollection.Item(keyItem))
                     End If
                 Next

@@ -52,8 +52,9 @@ Public MustInherit Class NodeControlBase
         Return Nothing
     End Function
     Public Function GetSettingAsDouble(ByVal key As String) As Double
-        ' Reads through the integer path, so a stored "2.7" comes back as 3.0.
-        Return Me.GetSettingAsInteger(key)
+        Dim val As String = GetSettingAsString(key)
+        If Not String.IsNullOrEmpty(val) Then Return CDbl(val)
+        Return Nothing
     End Function
     Public Function GetSettingAsGuid(ByVal key As String) As Guid
         Dim val As Guid

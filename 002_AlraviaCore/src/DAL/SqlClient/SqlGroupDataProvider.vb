@@ -196,9 +196,8 @@ Public Class SqlGroupDataProvider
 			cmd.CommandType = CommandType.StoredProcedure
 			cmd.Parameters.Add("@node_id", SqlDbType.Int).Value = node_id
 			con.Open()
-			' Counts only exactly one reported row as success, so a node removed from three
-			' groups, or from none, returns False.
-			Return (ExecuteNonQuery(cmd) = 1)
+			' Any number of rows counts as success, since the node may be in many groups or none.
+			Return (ExecuteNonQuery(cmd) >= 0)
 
 		End Using
 

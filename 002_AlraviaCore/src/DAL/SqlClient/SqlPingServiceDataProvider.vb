@@ -91,7 +91,7 @@ Namespace DAL.SqlClient
 
                 With command.Parameters
                     .Add("@ping_service_id", SqlDbType.Int).Value = record.ping_service_id
-                    .Add("@uri", SqlDbType.NVarChar, 50).Value = record.uri
+                    .Add("@uri", SqlDbType.NVarChar, 255).Value = record.uri
                     .Add("@last_modified_by", SqlDbType.NVarChar, 50).Value = record.last_modified_by
                 End With
 

@@ -323,7 +323,7 @@ Namespace DAL.SqlClient
                 With command.Parameters
                     .Add("@publish_task_id", SqlDbType.Int).Value = record.publish_task_id
                     .Add("@publish_id", SqlDbType.Int).Value = record.publish_id
-                    .Add("@task", SqlDbType.NVarChar, 50).Value = record.task
+                    .Add("@task", SqlDbType.NVarChar, 100).Value = record.task
                     .Add("@parameter_list", SqlDbType.NVarChar, 1000).Value = record.parameter_list
                     .Add("@last_modified_by", SqlDbType.NVarChar, 50).Value = record.last_modified_by
                 End With
