@@ -201,6 +201,14 @@ Public Class AdminEditingPagesTests
         e = s.Post(e, "lb_add", "ddl_cph", "main", "ctl_cphmanager$txt_name", "Layout box 2", "ddl_control", CStr(s.ControlId))
         Assert.Equal("main", Q("SELECT contentplaceholder FROM alravia_nodecontrol_tbl WHERE Name='Layout box 2' AND node_id=" & s.LayoutId))
         Assert.Contains("Layout box 2", e.Body)
+        ' A node-managing component of another website leaves this one's save on "Core".
+        Dim other As String = Q("INSERT INTO alravia_root_tbl (name) VALUES ('ed other'); SELECT LAST_INSERT_ID();")
+        Q("INSERT INTO alravia_component_tbl (component_id, root_id, name, manages_node) VALUES (" & (CInt(other) + 200000) & "," & other & ",'Ed other',1)")
+        Try
+            s.Post(s.Web.Get("/Admin/Host/LayoutEditor.aspx?node=" & s.LayoutId), "lb_save", "txt_name", "Standard")
+        Finally
+            Q("DELETE FROM alravia_component_tbl WHERE root_id=" & other & "; DELETE FROM alravia_root_tbl WHERE root_id=" & other)
+        End Try
     End Sub
 
     <Fact>
@@ -227,6 +235,8 @@ Public Class AdminEditingPagesTests
         ' The new page takes its child layout's controls.
         Assert.Contains("Layout box", Q("SELECT GROUP_CONCAT(Name) FROM alravia_nodecontrol_tbl WHERE node_id=" & team))
         Dim d = Designer(team)
+        ' Opened for About, then for Team, the add form names Team.
+        Assert.Contains("beside Team", s.Post(s.Post(d, "rpt_breadcrumb$ctl00$lb_open_nodeform"), "rpt_breadcrumb$ctl01$lb_open_nodeform").Body)
         Assert.Contains("Designer.aspx?node=" & about, d.Body)
         Assert.Contains("BranchPages.aspx?node=" & about, d.Body)
         Assert.Contains("BranchPages.aspx?node=0", d.Body)
@@ -329,6 +339,8 @@ Public Class AdminEditingPagesTests
             d = s.Post(d, "lht_" & f & ">Save", "lht_" & f & "$txt", "v " & f)
             Assert.Equal("v " & f, Node(p, If(f = "anchor_name", "page_anchor", f)))
         Next
+        d = s.Post(d, "lhddl_sitemap_url_priority>Save", "lhddl_sitemap_url_priority$ddl", "0.0")
+        Assert.Contains("<option selected=""selected"" value=""0.0"">", Designer(p).Body)
         d = s.Post(d, "lhddl_sitemap_url_priority>Save", "lhddl_sitemap_url_priority$ddl", "0.8")
         d = s.Post(d, "lhddl_sitemap_change_frequency>Save", "lhddl_sitemap_change_frequency$ddl", "weekly")
         d = s.Post(d, "lhddl_child_sort>Save", "lhddl_child_sort$ddl", "1")
@@ -368,6 +380,8 @@ Public Class AdminEditingPagesTests
         Dim order As String = Q("SELECT sort_order FROM alravia_nodecontrol_tbl WHERE Name='Box B' AND node_id=" & p)
         d = s.Post(d, "cphitem_2$rpt_controls$ctl01$lb_sortup")
         Assert.Equal(CStr(CInt(order) - 1), Q("SELECT sort_order FROM alravia_nodecontrol_tbl WHERE Name='Box B' AND node_id=" & p))
+        Assert.Equal(order, Q("SELECT sort_order FROM alravia_nodecontrol_tbl WHERE Name='Box A' AND node_id=" & p))
+        Assert.True(d.Body.IndexOf(">Box B<") < d.Body.IndexOf(">Box A<"), "Box B did not move up")
         d = s.Post(d, "cphitem_2$rpt_controls$ctl00$lb_call_editor")
         Assert.Contains("placed control", d.Body)
         d = s.Post(Designer(p), "cphitem_2$rpt_controls$ctl00$lb_move")

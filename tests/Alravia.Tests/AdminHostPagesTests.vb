@@ -204,6 +204,11 @@ Public Class AdminHostPagesTests
         Assert.Equal("~" & dir & "one.master", Q("SELECT master_virtual_path FROM alravia_mastertemplate_tbl WHERE master_template_id=" & id))
         Commit(d, "dwiz", "Delete", "Delete template", "Hp design")
         Assert.Equal("0", Q("SELECT COUNT(*) FROM alravia_mastertemplate_tbl WHERE master_template_id=" & id))
+        ' A name ending in "master" keeps its last letter before ".master".
+        Dim mp = Post(Post(w.Get("/Admin/Host/MasterPages.aspx"), "ddl_dir", "ddl_dir", dir), "lb_showaddmaster")
+        Post(Post(mp, "cwiz_newmasterpage>Create master page"), "cwiz_newmasterpage>Create", "txt_newmasterpage", "webmaster")
+        Assert.True(File.Exists(WebFile("Masters/" & s.Tag & "/webmaster.master")))
+        File.Delete(WebFile("Masters/" & s.Tag & "/webmaster.master"))
         File.Delete(master)
         p = Commit(Post(Post(w.Get("/Admin/Host/MasterPages.aspx"), "ddl_dir", "ddl_dir", "/Masters/"), "ddl_dir", "ddl_dir", dir), "dwiz_dir", "Delete this folder", "Delete folder")
         Assert.False(Directory.Exists(WebFile("Masters/" & s.Tag)))

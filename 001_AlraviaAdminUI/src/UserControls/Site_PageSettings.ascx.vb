@@ -199,9 +199,9 @@ Partial Public Class Site_PageSettings
         End If
         lht_meta_copyright.Text = n.meta_copyright
 
-        ' Formatting 1 gives "1", which matches no item, so it is written as "1.0". For example,
-        ' 0.5 formats as "0.5" and matches its item as it is.
-        Dim priority As String = IIf(n.sitemap_url_priority = 1, "1.0", String.Format("{0}", n.sitemap_url_priority))
+        ' Written with one decimal and a point, as the items are: 1 gives "1.0", 0 gives "0.0" and
+        ' 0.5 gives "0.5", whatever the server's culture.
+        Dim priority As String = n.sitemap_url_priority.ToString("0.0", Globalization.CultureInfo.InvariantCulture)
         lhddl_sitemap_url_priority.label = String.Format("<strong class='settingsSubTitle'>The XML Sitemap priority is set to:</strong> <span>{0}</span>", priority)
         lhddl_sitemap_url_priority.dropdownlist.SelectedValue = priority
 
@@ -489,7 +489,7 @@ Partial Public Class Site_PageSettings
             Case "lhddl_child_sort"
                 n.child_sort_type_id = lhddl_child_sort.dropdownlist.SelectedValue
             Case "lhddl_sitemap_url_priority"
-                n.sitemap_url_priority = lhddl.dropdownlist.SelectedValue
+                n.sitemap_url_priority = Double.Parse(lhddl.dropdownlist.SelectedValue, Globalization.CultureInfo.InvariantCulture)
             Case "lhddl_sitemap_change_frequency"
                 n.sitemap_change_frequency = lhddl.dropdownlist.SelectedValue.Substring(0, 1)
         End Select

@@ -154,8 +154,8 @@ Public Class Site_TreeScroller : Inherits AdminNavControlBase
     End Sub
 
     ''' <summary>
-    ''' The button texts hold a {0} placeholder filled with the chosen page's name. The node id
-    ''' passes on to lb_add_node.
+    ''' The button texts are built afresh from the chosen page's name, since view state keeps the
+    ''' last texts. The node id passes on to lb_add_node.
     ''' </summary>
     Protected Sub lb_open_nodeform_Click(ByVal sender As Object, ByVal e As EventArgs)
         div_add_node.Visible = True
@@ -163,8 +163,8 @@ Public Class Site_TreeScroller : Inherits AdminNavControlBase
         Dim node_id As Integer = CType(sender, LinkButton).CommandArgument
         Dim n As BLL.Node = BLL.Node.GetNode(node_id)
 
-        lb_addref_sibling.Text = String.Format(lb_addref_sibling.Text, n.menu_item_text)
-        lb_addref_subpage.Text = String.Format(lb_addref_subpage.Text, n.menu_item_text)
+        lb_addref_sibling.Text = String.Format("Add a page beside {0}", n.menu_item_text)
+        lb_addref_subpage.Text = String.Format("Add a page beneath {0}", n.menu_item_text)
 
         lb_add_node.CommandArgument = CType(sender, LinkButton).CommandArgument
 

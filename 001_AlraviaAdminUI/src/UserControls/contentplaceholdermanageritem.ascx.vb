@@ -221,9 +221,13 @@ Partial Public Class Site_ContentPlaceHolderManagerItem
     Protected Sub lb_sort_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim lb As LinkButton = DirectCast(sender, LinkButton)
         Dim cph = NodeControl.GetNodeControl(lb.CommandArgument)
+        ' The neighbour it passes, as Page_Load bound the list, takes this control's old order,
+        ' and this control moves one beyond it.
+        Dim i As Integer = nodecontrols.FindIndex(Function(nc) nc.node_control_id = cph.node_control_id)
+        Dim other As NodeControl = nodecontrols(If(lb.CommandName = "sortup", i - 1, i + 1))
+        other.sort_order = cph.sort_order
+        other.Update()
         If lb.CommandName = "sortup" Then
-            ' Only this control's sort_order moves by one, and the rebind shows the resulting
-            ' order.
             cph.sort_order = cph.sort_order - 1
         Else
             cph.sort_order = cph.sort_order + 1

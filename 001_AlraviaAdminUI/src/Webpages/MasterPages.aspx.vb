@@ -240,7 +240,7 @@ Partial Class MasterPages
 
                     'Make sure .master has a file extension
                     filename = Alravia.Core.BLL.Node.UrlRewriteVirtualPathEncoder(txt_newmasterpage.Text)
-                    If filename.ToLower().EndsWith("master") Then
+                    If filename.ToLower().EndsWith(".master") Then
                         ' The cut starts one character before "master", so the separator goes too:
                         ' an encoded "home.master" becomes "home", then ".master" is appended.
                         filename = filename.Substring(0, filename.ToLower().LastIndexOf("master") - 1)

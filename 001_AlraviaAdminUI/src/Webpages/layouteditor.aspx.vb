@@ -97,9 +97,9 @@ Public Class LayoutEditor
         Dim node As Core.BLL.Node = admin_current_node
         Dim component_id As Integer = 0
         Dim child_component_id As Integer = 0
-        ' A single-component site always uses the "Core" component for both the layout and its
-        ' children.
-        If Core.BLL.Component.GetComponents().Count = 1 Then
+        ' A site with one node-managing component or none (the lists were left unbound) always
+        ' uses the "Core" component for both the layout and its children.
+        If Core.BLL.Component.GetComponentsManageNode(admin_root.root_id).Count <= 1 Then
             component_id = Base.Globals.Settings.Components.ComponentItem("Core").component_id
             child_component_id = component_id
         Else
