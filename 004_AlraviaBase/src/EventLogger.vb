@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Configuration.ConfigurationElementCollection
 Public Class EventLogger
+    Private Shared ReadOnly log_lock As New Object
     Public Shared Sub Write(ByVal message As String, ByVal source As Object, Optional ByVal is_exeception As Boolean = False)
         ' Exceptions are written even when logging is turned off.
         If Globals.Settings.EnableLogging Or is_exeception Then
@@ -13,11 +14,14 @@ Public Class EventLogger
             If is_exeception Then logfile_name &= "_errors"
             logfile_name = log_dir & logfile_name & ".txt"
 
-            ' Opened in append mode, so earlier entries for the day are kept.
-            Dim sw As StreamWriter = New StreamWriter(logfile_name, True)
-            Using sw
-                sw.WriteLine(DateTime.Now & vbTab & message & vbTab & source.ToString())
-            End Using
+            ' Opened in append mode, so earlier entries for the day are kept. Writers take turns,
+            ' because a second open of the file fails while another writer holds it.
+            SyncLock log_lock
+                Dim sw As StreamWriter = New StreamWriter(logfile_name, True)
+                Using sw
+                    sw.WriteLine(DateTime.Now & vbTab & message & vbTab & source.ToString())
+                End Using
+            End SyncLock
         End If
     End Sub
 End Class

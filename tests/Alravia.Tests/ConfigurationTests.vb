@@ -37,6 +37,8 @@ Public Class ConfigurationTests
         Assert.True(root.EnableCaching)
         Assert.Equal(5, root.CacheDuration)
         Assert.Contains("Database=alravia", root.ConnectionString)
+        ' Without the attribute, the default names a connection string that exists.
+        Assert.NotNull(System.Web.Configuration.WebConfigurationManager.ConnectionStrings(New AlraviaSection().defaultConnectionStringName))
         Assert.Equal("false", ConfigurationBase.SmtpServer)
         Assert.Equal("false", Base.Globals.Settings.Version)
         Assert.False(ConfigurationBase.EnableLogging)

@@ -296,12 +296,15 @@ Public Class PublicCallsTests
         Dim day As String = Path.Combine(work, "logs", Date.Now.ToString("yyyy-MM-dd"))
         Assert.Contains(vbTab & "all is well" & vbTab & "PublicCallsTests", File.ReadAllText(day & ".txt"))
         Assert.Contains(vbTab & "it broke" & vbTab & "PublicCallsTests", File.ReadAllText(day & "_errors.txt"))
+        Assert.Equal(200, File.ReadAllLines(day & "_errors.txt").Count(Function(l) l.EndsWith(vbTab & "PublicCallsTests.Parallel")))
     End Sub
 
     Public Shared Sub MailAndLogInApp()
         Alravia.Core.Net.Emailer.Send("reader@example.org", "site@example.org", "Hello", "<p>Hello</p>")
         EventLogger.Write("all is well", "PublicCallsTests")
         EventLogger.Write("it broke", "PublicCallsTests", True)
+        ' Entries written at the same moment are all kept.
+        Threading.Tasks.Parallel.For(0, 200, Sub(i) EventLogger.Write("entry " & i, "PublicCallsTests.Parallel", True))
     End Sub
 
 End Class

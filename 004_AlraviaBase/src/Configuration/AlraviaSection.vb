@@ -12,7 +12,7 @@ Namespace Configuration
         ''' <summary>
         ''' This default is used only when the attribute is absent from the section.
         ''' </summary>
-        <ConfigurationProperty("defaultConnectionStringName", DefaultValue:="LogcalSqlServer")> _
+        <ConfigurationProperty("defaultConnectionStringName", DefaultValue:="LocalSqlServer")> _
         Public Property defaultConnectionStringName() As String
             Get
                 Return Me("defaultConnectionStringName").ToString

@@ -86,7 +86,7 @@ Namespace Configuration
         ''' <summary>
         ''' Used when a provider entry omits connectionStringName.
         ''' </summary>
-        <ConfigurationProperty("defaultConnectionStringName", DefaultValue:="LogcalSqlServer")> _
+        <ConfigurationProperty("defaultConnectionStringName", DefaultValue:="LocalSqlServer")> _
            Public Property defaultConnectionStringName() As String
             Get
                 Return Me("defaultConnectionStringName").ToString

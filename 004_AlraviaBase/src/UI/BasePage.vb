@@ -67,7 +67,7 @@ Public MustInherit Class BasePage
             If TypeOf (ctrl) Is HtmlLink Then
                 Dim link As HtmlLink = CType(ctrl, HtmlLink)
                 ' Matches the stylesheet links that ASP.NET themes add from App_Themes.
-                If link.Attributes("rel").ToLower() = "stylesheet" And link.Href.Contains("/App_Themes/") Then
+                If LCase(link.Attributes("rel")) = "stylesheet" And link.Href.Contains("/App_Themes/") Then
                     Page.Header.Controls.Remove(ctrl)
                 Else
                     index += 1
