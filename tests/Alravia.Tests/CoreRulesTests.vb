@@ -184,6 +184,18 @@ Public Class CoreRulesTests
         Assert.Equal("a-b-c", Alravia.Core.BLL.Node.UrlRewriteVirtualPathEncoder("a/b\c"))
     End Sub
 
+    <Fact>
+    Public Sub Resized_image_stays_within_the_maximum()
+        Using bmp As New System.Drawing.Bitmap(420, 100), input As New IO.MemoryStream()
+            bmp.Save(input, System.Drawing.Imaging.ImageFormat.Png)
+            input.Position = 0
+            Using output As IO.Stream = Alravia.Core.UI.Groove.ResizeAndSaveImage(input, 300, 300, System.Drawing.Imaging.ImageFormat.Png),
+                  resized As System.Drawing.Image = System.Drawing.Image.FromStream(output)
+                Assert.True(resized.Width <= 300, "width " & resized.Width)
+            End Using
+        End Using
+    End Sub
+
     ''' <summary>
     ''' The admin's copy of the query string leaves out node and permid, in any case, and keeps a
     ''' bare value.

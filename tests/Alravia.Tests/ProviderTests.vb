@@ -367,6 +367,9 @@ Public Class ProviderTests
             Assert.True(width.Update())
             Assert.False(controls.GetControlSetting(width.node_control_setting_id).always_replicate_on_publish)
             Assert.Equal("3", BLL.ControlSetting.GetControlSettingsDictionary(main_id)("Width").value)
+            Assert.Equal("3", BLL.ControlSetting.GetControlSetting(width.node_control_setting_id).value)
+            Assert.True(BLL.ControlSetting.InsertUpdateControlSetting(main_id, "Width", "4", False))
+            Assert.Equal("4", BLL.ControlSetting.GetControlSetting(width.node_control_setting_id).value)
             Assert.True(controls.DeleteControlSetting(width.node_control_setting_id))
 
             Assert.True(controls.DeleteNodeControl(side_id))
@@ -525,6 +528,11 @@ Public Class ProviderTests
             Dim id As Integer = publishes.InsertPublish(New PublishDetails(0, root_id, Now, "w", "", T, T, "test"))
             Assert.True(publishes.WorkingPublishExists(root_id))
             Assert.Equal(id, Assert.Single(publishes.GetPublishes(root_id, "w")).publish_id)
+            ' Through the business layer, each root has its own answer.
+            Dim other_id As Integer = NewRoot()
+            Assert.True(BLL.Publish.WorkingPublishExists(root_id))
+            Assert.False(BLL.Publish.WorkingPublishExists(other_id))
+            DropRoot(other_id)
             Dim publish As PublishDetails = publishes.GetPublish(id)
             publish.publish_type = "c"
             Assert.True(publishes.UpdatePublish(publish))

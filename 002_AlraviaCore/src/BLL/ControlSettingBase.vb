@@ -244,8 +244,8 @@ Namespace BLL
             ' Save the item
             Dim itemSaved As Boolean = CoreProvider.Control().InsertUpdateControlSetting(dalObject)
 
-            'purge all
-            PurgeCacheItems("controlsetting_controlsettings")
+            'purge all, single items too, since the id of an updated row is not known here
+            PurgeCacheItems("controlsetting_controlsetting")
 
             ' Unlike InsertControlSetting and UpdateControlSetting, the strings go to the provider
             ' without ConvertNullToEmptyString, so Nothing reaches it unchanged. The id is 0

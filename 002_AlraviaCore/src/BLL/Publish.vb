@@ -187,8 +187,7 @@ Namespace BLL
         End Function
 
         Public Shared Function WorkingPublishExists(ByVal root_id As Integer) As Boolean
-            ' The key does not include root_id.
-            Dim cacheKey As String = "publish_publish_working_exists"
+            Dim cacheKey As String = "publish_publish_working_exists_" & root_id.ToString
             Dim retVal As Boolean = False
             If ProviderSettings.EnableCaching And BizObject.Cache(cacheKey) IsNot Nothing Then
                 retVal = CBool(BizObject.Cache(cacheKey))

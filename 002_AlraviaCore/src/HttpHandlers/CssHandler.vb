@@ -152,11 +152,11 @@ Namespace HttpHandlers
         End Function
 
         ''' <summary>
-        ''' Order matters, e.g. "a {  color: red; }" becomes "a {color: red; }", then "a{color: red;
-        ''' }", "a{color:red; }", "a{color:red;}" and finally "a{color:red}".
+        ''' Order matters, e.g. "a {  color: red; }" becomes "a { color: red; }", then "a{ color: red;
+        ''' }", "a{ color:red; }", "a{ color:red;}" and finally "a{ color:red}".
         ''' </summary>
         Private Shared Function StripWhitespace(ByVal body As String) As String
-            body = body.Replace("  ", String.Empty)
+            body = body.Replace("  ", ChrW(32))
             body = body.Replace(Environment.NewLine, String.Empty)
             body = body.Replace(ChrW(9), String.Empty)
             body = body.Replace(ChrW(32) & "{", "{")

@@ -78,7 +78,7 @@ Namespace HttpHandlers
                         priority = "1.0"
                         If current_node.sitemap_url_priority < 1 Then
                             Dim i As Double = current_node.sitemap_url_priority
-                            priority = i.ToString.PadLeft(3, "0")
+                            priority = i.ToString(System.Globalization.CultureInfo.InvariantCulture).PadLeft(3, "0")
                         End If
                         writer.WriteElementString("priority", priority)
                         writer.WriteEndElement()

@@ -27,7 +27,7 @@ Namespace HttpModules
             Dim appPath As String = context.Request.ApplicationPath
             ' Strips the application path and leaves an uppercased path, e.g. app "/site" with
             ' request "/site/about.aspx" gives "/ABOUT.ASPX".
-            If Not appPath = "/" Then path_info = path_info.Replace(appPath.ToUpper, String.Empty)
+            If Not appPath = "/" Then path_info = path_info.Substring(appPath.Length)
             Dim requestPath As String = String.Format("{0}{1}", appPath, path_info)
             Dim pathExists As Boolean = System.IO.File.Exists(context.Server.MapPath(requestPath))
 

@@ -196,7 +196,7 @@ Namespace UI
                 ' "/cms/Admin/Site/Designer.aspx?node=42".
                 Dim admin_designer_url As String = String.Format("{0}{1}Designer.aspx?node={2}", appPath, Groove.path_admin_site.Replace("~", String.Empty), Groove.site_current_node.node_id.ToString)
                 Dim html_admin_link As String = String.Format("<span id=""alraviaBadge""><a href=""{0}"" title=""Link to Alravia page administration"">Edit this page</a></span>", admin_designer_url)
-                html = html.Insert(html.ToLowerInvariant.LastIndexOf("</body>") - 1, html_admin_link)
+                html = html.Insert(html.ToLowerInvariant.LastIndexOf("</body>"), html_admin_link)
                 writer.Write(html)
             Else
                 MyBase.Render(writer)

@@ -283,18 +283,18 @@ Namespace UI
 
 #Region "resize images"
         ''' <summary>
-        ''' The ratios are Integer, so the Double quotients are rounded. For example, 1200x600 with
-        ''' a 300x300 maximum gives wRatio 4 and hRatio 2, so the image is scaled to 300x150. When
-        ''' both ratios round to 0, or a maximum is 0, the size conversion overflows and Nothing is
-        ''' returned.
+        ''' The ratios are Integer, so the Double quotients are rounded up. For example, 1200x600
+        ''' with a 300x300 maximum gives wRatio 4 and hRatio 2, so the image is scaled to 300x150,
+        ''' and 420x100 gives wRatio 2, so it is scaled to 210x50. An image within the maximum keeps
+        ''' its size. When a maximum is 0, the ratio conversion overflows and Nothing is returned.
         ''' </summary>
         Public Shared Function ResizeAndSaveImage(ByVal ImageRelativePath As String, ByVal MaxWidth As Integer, ByVal MaxHeight As Integer, ByVal NewImageName As String, _
                                                   ByVal SaveLocationRelativePath As String, ByVal ImgFormat As System.Drawing.Imaging.ImageFormat) As String
             Try
                 Dim myCallback As New System.Drawing.Image.GetThumbnailImageAbort(AddressOf ThumbnailCallback)
                 Dim ImgToResize As System.Drawing.Image = System.Drawing.Image.FromFile(HttpContext.Current.Server.MapPath(ImageRelativePath))
-                Dim hRatio As Integer = ImgToResize.Height / MaxHeight
-                Dim wRatio As Integer = ImgToResize.Width / MaxWidth
+                Dim hRatio As Integer = Math.Ceiling(ImgToResize.Height / MaxHeight)
+                Dim wRatio As Integer = Math.Ceiling(ImgToResize.Width / MaxWidth)
                 Dim ResizedImage As System.Drawing.Image = Nothing
                 If wRatio > hRatio Then
                     ResizedImage = ImgToResize.GetThumbnailImage(ImgToResize.Width / wRatio, ImgToResize.Height / wRatio, myCallback, IntPtr.Zero)
@@ -315,15 +315,15 @@ Namespace UI
         ''' <summary>
         ''' The same scaling rules apply as in the file overload. The result is a new MemoryStream
         ''' rewound to position 0. The input stream is neither rewound nor closed here. A failure
-        ''' before the MemoryStream is created returns Nothing.
+        ''' returns Nothing.
         ''' </summary>
         Public Shared Function ResizeAndSaveImage(ByVal ImageStream As IO.Stream, ByVal MaxWidth As Integer, ByVal MaxHeight As Integer, ByVal ImgFormat As System.Drawing.Imaging.ImageFormat) As IO.Stream
             Dim LocalStream As IO.Stream = Nothing
             Try
                 Dim myCallback As New System.Drawing.Image.GetThumbnailImageAbort(AddressOf ThumbnailCallback)
                 Dim ImgToResize As System.Drawing.Image = System.Drawing.Image.FromStream(ImageStream)
-                Dim hRatio As Integer = ImgToResize.Height / MaxHeight
-                Dim wRatio As Integer = ImgToResize.Width / MaxWidth
+                Dim hRatio As Integer = Math.Ceiling(ImgToResize.Height / MaxHeight)
+                Dim wRatio As Integer = Math.Ceiling(ImgToResize.Width / MaxWidth)
                 Dim ResizedImage As System.Drawing.Image = Nothing
                 If wRatio > hRatio Then
                     ResizedImage = ImgToResize.GetThumbnailImage(ImgToResize.Width / wRatio, ImgToResize.Height / wRatio, myCallback, IntPtr.Zero)
@@ -337,7 +337,7 @@ Namespace UI
                 ResizedImage.Dispose()
                 Return LocalStream
             Catch
-                Return LocalStream
+                Return Nothing
             End Try
         End Function
 
