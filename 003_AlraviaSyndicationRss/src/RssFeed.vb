@@ -58,7 +58,7 @@ Public Class RssFeed
     ''' URI. When cacheData is False the cache is neither read nor written.
     ''' </summary>
     Public Shared Function Load(ByVal source As Uri, Optional ByVal max_items As Integer = 0, Optional ByVal cacheData As Boolean = True, Optional ByVal cacheDuration As Integer = 30, Optional ByVal useragent As String = "") As RssFeed
-        Dim key As String = String.Format("RssFeed_{0}", source.ToString())
+        Dim key As String = String.Format("RssFeed_{0}", source)
         Dim xml As String = String.Empty
         Dim feed As RssFeed = Nothing
 
@@ -69,9 +69,11 @@ Public Class RssFeed
                 Dim resp As System.Net.HttpWebResponse = SyndicationEncodingUtility.CreateHttpWebResponse(source, useragent)
 
                 If resp IsNot Nothing Then
-                    ' StreamReader decodes the body as UTF-8 unless a byte order mark says
-                    ' otherwise; any charset in the response header is not consulted here.
-                    Using reader As System.IO.StreamReader = New System.IO.StreamReader(resp.GetResponseStream())
+                    ' StreamReader decodes the body in the charset that the response header
+                    ' names, else as UTF-8, unless a byte order mark says otherwise.
+                    Dim body_encoding As Encoding = Encoding.UTF8
+                    If resp.ContentType.ToLowerInvariant().Contains("charset=") Then body_encoding = Encoding.GetEncoding(resp.CharacterSet)
+                    Using reader As System.IO.StreamReader = New System.IO.StreamReader(resp.GetResponseStream(), body_encoding, True)
                         xml = reader.ReadToEnd()
                     End Using
 

@@ -95,6 +95,11 @@ Public Class RssTests
                             "<?xml version=""1.0""?><rss version=""2.0""><channel><title>Served</title><link>http://127.0.0.1/</link><item><title>One</title><link>http://127.0.0.1/1</link></item></channel></rss>",
                             "not xml <")
                         Dim bytes As Byte() = Text.Encoding.UTF8.GetBytes(body)
+                        If ctx.Request.Url.AbsolutePath = "/latin1" Then
+                            ' A single-byte charset named only in the response header.
+                            ctx.Response.ContentType = "text/xml; charset=ISO-8859-1"
+                            bytes = Text.Encoding.GetEncoding("ISO-8859-1").GetBytes("<rss version=""2.0""><channel><title>Caf" & ChrW(&HE9) & "</title><link>http://127.0.0.1/</link></channel></rss>")
+                        End If
                         ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
                         ctx.Response.Close()
                     End While
@@ -105,7 +110,7 @@ Public Class RssTests
         server.Start()
         Try
             HostedApp.Run(AddressOf New LoadProbe With {.Port = port}.Run)
-            Assert.Equal(New String() {"probe/1.0", "probe/1.0"}, agents.ToArray())
+            Assert.Equal(New String() {"probe/1.0", "probe/1.0", "probe/1.0"}, agents.ToArray())
         Finally
             listener.Stop()
         End Try
@@ -121,6 +126,7 @@ Public Class RssTests
             Assert.Equal("One", feed.channel.items(0).title)
             Assert.Same(feed, RssFeed.Load(url, useragent:="probe/1.0"))
             Assert.Null(RssFeed.Load(New Uri("http://127.0.0.1:" & Port & "/broken"), useragent:="probe/1.0"))
+            Assert.Equal("Caf" & ChrW(&HE9), RssFeed.Load(New Uri("http://127.0.0.1:" & Port & "/latin1"), useragent:="probe/1.0").channel.title)
         End Sub
     End Class
 
