@@ -146,7 +146,6 @@ Partial Public Class Site_PageSettings
                 img.Src = "nothumbnail.jpg"
                 img.Alt = "A Thumbnail has not been set for this page"
             End If
-            img.Alt = "Thumbnail"
             lbl_imagetype.Text = "Thumbnail"
             lb_view_image.Text = "View Main Image"
             lht_change_image.Text = n.thumbnail
@@ -248,7 +247,7 @@ Partial Public Class Site_PageSettings
         ' says so.
         If Groove.publish_admin_pending.Count > 0 Then
             chk_managed_on_publish.Enabled = False
-            chk_managed_on_publish.Text &= " (publishes pending)"
+            chk_managed_on_publish.Text = "Managed by publishing (publishes pending)"
         End If
         chk_archived.Checked = n.archived
         ' The archived checkbox is always hidden here, though its handler is still wired.

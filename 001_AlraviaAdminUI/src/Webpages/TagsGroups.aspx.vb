@@ -314,7 +314,7 @@ Partial Public Class TagsGroups
     Private ReadOnly Property tag_standeviation() As Double
         Get
 
-            Dim sumOfSquaredError As Integer = 0
+            Dim sumOfSquaredError As Double = 0
             Dim individualTag As Tag = Nothing
             For Each individualTag In Groove.admin_root.tags
                 sumOfSquaredError = sumOfSquaredError + (individualTag.count - tag_averagecount) ^ 2

@@ -136,7 +136,7 @@ Public Class WebsiteInformation
     Protected Sub lb_add_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lb_add.Click
         Dim domain_name As String = txt_domainname.Text
         If domain_name.ToLower.StartsWith("http://") Then
-            domain_name = domain_name.Replace("http://", String.Empty)
+            domain_name = domain_name.Substring("http://".Length)
         End If
         Domain.InsertDomain(Groove.admin_root.root_id, domain_name, False)
         txt_domainname.Text = String.Empty

@@ -47,8 +47,8 @@ Public Class MasterPageEditor
         If master_template IsNot Nothing Then
             ' Overwrites the template file with the editor contents.
             WriteTextFileContents(master_template.path, txt_source_editor.Text)
+            Response.Redirect(String.Format("{0}MasterPageEditor.aspx?master={1}", path_admin_host, master_template.master_template_id.ToString()))
         End If
-        Response.Redirect(String.Format("{0}MasterPageEditor.aspx?master={1}", path_admin_host, master_template.master_template_id.ToString()))
     End Sub
 End Class
 End Namespace

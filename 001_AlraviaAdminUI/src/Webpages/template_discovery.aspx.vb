@@ -6,10 +6,10 @@ Public Class template_discovery
     ''' </summary>
     Protected Overrides Sub OnPreInit(ByVal e As System.EventArgs)
         MyBase.OnPreInit(e)
-        ' A missing "master" value converts to 0, so no master is set and the error element is
-        ' written.
+        ' A missing "master" value converts to 0, and an id may match no template; either way no
+        ' master is set and the error element is written.
         Dim master_template_id As Integer = CType(Request.QueryString("master"), Integer)
-        If master_template_id > 0 Then
+        If master_template_id > 0 AndAlso Alravia.Core.BLL.MasterTemplate.GetMasterTemplate(master_template_id) IsNot Nothing Then
             Me.MasterPageFile = Alravia.Core.BLL.MasterTemplate.GetMasterTemplate(master_template_id).master_virtual_path
         End If
     End Sub
