@@ -9,8 +9,10 @@ Public Class template_discovery
         ' A missing "master" value converts to 0, and an id may match no template; either way no
         ' master is set and the error element is written.
         Dim master_template_id As Integer = CType(Request.QueryString("master"), Integer)
-        If master_template_id > 0 AndAlso Alravia.Core.BLL.MasterTemplate.GetMasterTemplate(master_template_id) IsNot Nothing Then
-            Me.MasterPageFile = Alravia.Core.BLL.MasterTemplate.GetMasterTemplate(master_template_id).master_virtual_path
+        Dim master_template As Alravia.Core.BLL.MasterTemplate = Nothing
+        If master_template_id > 0 Then master_template = Alravia.Core.BLL.MasterTemplate.GetMasterTemplate(master_template_id)
+        If master_template IsNot Nothing Then
+            Me.MasterPageFile = master_template.master_virtual_path
         End If
     End Sub
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load

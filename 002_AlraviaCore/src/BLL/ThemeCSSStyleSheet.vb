@@ -61,7 +61,7 @@ Namespace BLL
         ''' </summary>
         Public Function Save() As Boolean
             If _state = content_state.changed Then
-                PurgeCacheItems("alravia_manifest_theme_file_" + href.Replace("~", String.Empty).Replace("/", String.Empty))
+                PurgeCacheItems(cache_key)
                 Return Groove.WriteTextFileContents(path, contents())
             Else
                 Return True
@@ -83,12 +83,11 @@ Namespace BLL
                 ' the file was empty. The cache key is the href with "~" and "/" removed, so
                 ' "~/App_Themes/blue/site.css" becomes "App_Themesbluesite.css".
                 If String.IsNullOrEmpty(_contents) And _state = content_state.empty Then
-                    Dim key As String = "alravia_manifest_theme_file_" + href.Replace("~", String.Empty).Replace("/", String.Empty)
-                    If ProviderSettings.EnableCaching And (Cache(key) IsNot Nothing) Then
-                        _contents = CType(Cache(key), String)
+                    If ProviderSettings.EnableCaching And (Cache(cache_key) IsNot Nothing) Then
+                        _contents = CType(Cache(cache_key), String)
                     Else
                         _contents = Groove.GetTextFileContents(path)
-                        CacheData(key, _contents)
+                        CacheData(cache_key, _contents)
                     End If
                     _state = content_state.loaded
                 End If
@@ -103,6 +102,15 @@ Namespace BLL
         End Property
 
         Private _contents As String = String.Empty
+
+        ''' <summary>
+        ''' The cache key of the contents, shared by the getter and Save.
+        ''' </summary>
+        Private ReadOnly Property cache_key() As String
+            Get
+                Return "alravia_manifest_theme_file_" + href.Replace("~", String.Empty).Replace("/", String.Empty)
+            End Get
+        End Property
 
         Public Property href() As String Implements ICSSStyleSheet.href
             Get
