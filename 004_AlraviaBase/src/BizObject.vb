@@ -7,10 +7,7 @@ Imports System.Security.Principal
 ''' while a web request is being handled.
 ''' </summary>
 Public MustInherit Class BizObject
-    ''' <summary>
-    ''' Equals Integer.MaxValue.
-    ''' </summary>
-    Protected Const MAXROWS As Integer = 2147483647
+    Protected Const MAXROWS As Integer = Integer.MaxValue
 
     ' Properties
 #Region "Properties"

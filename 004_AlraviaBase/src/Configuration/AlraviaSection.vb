@@ -135,8 +135,6 @@ Namespace Configuration
         ''' </summary>
         ReadOnly Property GetComponentSectionByComponentID(ByVal component_id As Integer) As ComponentElement
             Get
-                Dim foundit As Integer = 0
-                Dim IsDisposable As Boolean = False
                 Dim componentSection As ComponentElement = Nothing
 
                 For Each componentSection In Components
