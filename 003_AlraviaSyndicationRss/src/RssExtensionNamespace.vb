@@ -61,11 +61,11 @@ Public Class RssExtensionNamespace
     Private m_abbr As String
     Public Property namespace_uri() As Uri
         Get
-            Return m_namepace_uri
+            Return m_namespace_uri
         End Get
         Set(ByVal value As Uri)
-            m_namepace_uri = value
+            m_namespace_uri = value
         End Set
     End Property
-    Private m_namepace_uri As Uri
+    Private m_namespace_uri As Uri
 End Class
