@@ -115,9 +115,8 @@ Namespace BLL
 
             Dim record As ChildNodeSortDetails = Nothing
 
-            ' Record and record are the same variable, since VB names ignore case; a Nothing
-            ' recordset throws here.
-            For Each Record In recordset
+            ' A Nothing recordset throws here.
+            For Each record In recordset
                 ChildNodeSorts.Add(GetChildNodeSortFromChildNodeSortDetails(record))
             Next
 

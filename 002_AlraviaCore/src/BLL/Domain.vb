@@ -170,7 +170,7 @@ Namespace BLL
 
 		Public Shared Function DeleteDomain(ByVal domain_id As Integer) As Boolean
 
-			Dim Count As Boolean = CoreProvider.Domain.DeleteDomain(domain_id)
+			Dim deleted As Boolean = CoreProvider.Domain.DeleteDomain(domain_id)
 
 			' The deletion event is raised whether or not the provider reported a row removed. The
 			' root-wide delete below raises it only on success.
@@ -182,13 +182,13 @@ Namespace BLL
 			BizObject.PurgeCacheItems("domain_domain_" & domain_id.ToString)
 			BizObject.PurgeCacheItems("domain_domain_primary_")
 
-			Return Count
+			Return deleted
 		End Function
 
 		Public Shared Function DeleteDomainByRootID(ByVal root_id As Integer) As Boolean
 
-			Dim Count As Boolean = CoreProvider.Domain.DeleteDomainByRootID(root_id)
-			If Count Then
+			Dim deleted As Boolean = CoreProvider.Domain.DeleteDomainByRootID(root_id)
+			If deleted Then
 				Dim e As New Alravia.Base.RecordDeletedEvent("Domains(s) with root_id", root_id, Nothing)
 				e.Raise()
 			End If
@@ -196,7 +196,7 @@ Namespace BLL
 			BizObject.PurgeCacheItems("domain_domains")
 			BizObject.PurgeCacheItems("domain_domain")
 
-			Return Count
+			Return deleted
 		End Function
 
 #End Region

@@ -191,12 +191,12 @@ Namespace BLL
 		Public Shared Function InsertGroup(ByVal root_id As Integer, ByVal Name As String, ByVal Description As String) As Integer
 			' This holds the id returned by the provider, not a count. The created and modified
 			' dates are left as Nothing (DateTime.MinValue).
-			Dim affected As Integer = CoreProvider.Group.InsertGroup(New GroupDetails(0, CInt(BizObject.ConvertNullToIntegerZero(root_id)), BizObject.ConvertNullToEmptyString(Name), BizObject.ConvertNullToEmptyString(Description), Nothing, Nothing, BizObject.CurrentUserName))
+			Dim newId As Integer = CoreProvider.Group.InsertGroup(New GroupDetails(0, CInt(BizObject.ConvertNullToIntegerZero(root_id)), BizObject.ConvertNullToEmptyString(Name), BizObject.ConvertNullToEmptyString(Description), Nothing, Nothing, BizObject.CurrentUserName))
 
 			BizObject.PurgeCacheItems("group_group")
 			BizObject.PurgeCacheItems("node_nodes_group")
 
-			Return affected
+			Return newId
 		End Function
 
 		Public Shared Function UpdateGroup(ByVal group_id As Integer, ByVal root_id As Integer, ByVal Name As String, ByVal Description As String) As Boolean
@@ -214,9 +214,9 @@ Namespace BLL
 
 		Public Shared Function DeleteGroup(ByVal group_id As Integer) As Boolean
 
-			Dim Count As Boolean
+			Dim deleted As Boolean
 
-			Count = CoreProvider.Group.DeleteGroup(group_id)
+			deleted = CoreProvider.Group.DeleteGroup(group_id)
 
 			' The deletion event is raised even when the provider reports nothing deleted.
 			Dim e As New Alravia.Base.RecordDeletedEvent("Group", group_id, Nothing)
@@ -225,7 +225,7 @@ Namespace BLL
 			BizObject.PurgeCacheItems("group_group")
 			BizObject.PurgeCacheItems("node_nodes_group")
 
-			Return Count
+			Return deleted
 		End Function
 
 #End Region

@@ -119,16 +119,16 @@ Namespace BLL
 			' If no embedded-controls template is found, one is created from the configured text
 			' and then reloaded by its new id. It is created under root_id 0.
 			If masterTemplate Is Nothing Then
-				Dim newGuid As Integer
+				Dim newId As Integer
 				Dim masterText As String
 
 				masterText = Alravia.Base.Configuration.ConfigurationBase.EmbeddedControlsMaster
 
-				' The configured text goes in as the master_virtual_path argument. newGuid
+				' The configured text goes in as the master_virtual_path argument. newId
 				' receives the Integer id.
-				newGuid = MasterTemplate.InsertMasterTemplate("Embedded Controls Master", masterText)
+				newId = MasterTemplate.InsertMasterTemplate("Embedded Controls Master", masterText)
 
-				masterTemplate = GetMasterTemplate(newGuid)
+				masterTemplate = GetMasterTemplate(newId)
 			End If
 
 			Return masterTemplate

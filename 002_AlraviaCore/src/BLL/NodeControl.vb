@@ -199,10 +199,10 @@ Namespace BLL
             Return retval
         End Function
 
-        Public Shared Function InsertNodeControl(ByVal node_id As Integer, ByVal control_id As Integer, ByVal Name As String, ByVal controlplaceholder As String, ByVal sort_order As Integer, Optional ByVal publish_id As Integer = 0, Optional ByVal display As Boolean = True) As Integer
+        Public Shared Function InsertNodeControl(ByVal node_id As Integer, ByVal control_id As Integer, ByVal Name As String, ByVal contentplaceholder As String, ByVal sort_order As Integer, Optional ByVal publish_id As Integer = 0, Optional ByVal display As Boolean = True) As Integer
             ' NodeControlDetails takes display before sort_order, the reverse of this class's
             ' constructor. The id is 0, and the date and key slots are Nothing for a new row.
-            Dim details As New NodeControlDetails(0, BizObject.ConvertNullToIntegerZero(node_id), BizObject.ConvertNullToIntegerZero(control_id), BizObject.ConvertNullToIntegerZero(publish_id), BizObject.ConvertNullToEmptyString(Name), BizObject.ConvertNullToEmptyString(controlplaceholder), display, BizObject.ConvertNullToIntegerZero(sort_order), Nothing, Nothing, Nothing, BizObject.CurrentUserName)
+            Dim details As New NodeControlDetails(0, BizObject.ConvertNullToIntegerZero(node_id), BizObject.ConvertNullToIntegerZero(control_id), BizObject.ConvertNullToIntegerZero(publish_id), BizObject.ConvertNullToEmptyString(Name), BizObject.ConvertNullToEmptyString(contentplaceholder), display, BizObject.ConvertNullToIntegerZero(sort_order), Nothing, Nothing, Nothing, BizObject.CurrentUserName)
             ' The copy methods use the returned Integer as the new row's node_control_id.
             Dim returnValue As Integer = CoreProvider.Control().InsertNodeControl(details)
             BizObject.PurgeCacheItems("nodecontrol_nodecontrols")
@@ -349,9 +349,9 @@ Namespace BLL
             Return returnValue
         End Function
 
-        Public Shared Function UpdateNodeControl(ByVal node_control_id As Integer, ByVal node_id As Integer, ByVal control_id As Integer, ByVal publish_id As Integer, ByVal Name As String, ByVal controlplaceholder As String, ByVal sort_order As Integer, Optional ByVal display As Boolean = True) As Boolean
+        Public Shared Function UpdateNodeControl(ByVal node_control_id As Integer, ByVal node_id As Integer, ByVal control_id As Integer, ByVal publish_id As Integer, ByVal Name As String, ByVal contentplaceholder As String, ByVal sort_order As Integer, Optional ByVal display As Boolean = True) As Boolean
             ' Dates and key go as Nothing, and last_modified_by is the current user, as on insert.
-            Dim details As New NodeControlDetails(node_control_id, BizObject.ConvertNullToIntegerZero(node_id), BizObject.ConvertNullToIntegerZero(control_id), BizObject.ConvertNullToIntegerZero(publish_id), BizObject.ConvertNullToEmptyString(Name), BizObject.ConvertNullToEmptyString(controlplaceholder), display, BizObject.ConvertNullToIntegerZero(sort_order), Nothing, Nothing, Nothing, BizObject.CurrentUserName)
+            Dim details As New NodeControlDetails(node_control_id, BizObject.ConvertNullToIntegerZero(node_id), BizObject.ConvertNullToIntegerZero(control_id), BizObject.ConvertNullToIntegerZero(publish_id), BizObject.ConvertNullToEmptyString(Name), BizObject.ConvertNullToEmptyString(contentplaceholder), display, BizObject.ConvertNullToIntegerZero(sort_order), Nothing, Nothing, Nothing, BizObject.CurrentUserName)
             Dim returnValue As Boolean = CoreProvider.Control().UpdateNodeControl(details)
             BizObject.PurgeCacheItems("nodecontrol_nodecontrol")
             Return returnValue
