@@ -209,7 +209,7 @@ Namespace BLL
 
 				' check for errors
 				If xDoc.DocumentElement.LocalName = "error" Then
-					Throw New Exception(xDoc.DocumentElement.InnerText & "<br />MAKE CERTAIN YOUR MASTER PAGE EXISTS ON PATH INDICATED " & sourceUrl.ToString)
+					Throw New Exception(xDoc.DocumentElement.InnerText & "<br />MAKE CERTAIN YOUR MASTER PAGE EXISTS ON PATH INDICATED " & sourceUrl)
 				End If
 
 				' grab the c.p.

@@ -262,12 +262,11 @@ Namespace BLL
                         'get all html data and properties from the current published copy
 
                         Dim theRegisteredControl = RegisteredControl.GetRegisteredControl(theNodeControl.control_id)
-                        Dim ascx_source As Object = Nothing
                         Dim loadedControl = New UserControl()
                         ' LoadControl raises when the registered ascx path cannot be loaded, which
                         ' stops the copy partway through. theRegisteredControl must exist for its
                         ' path to be read.
-                        ascx_source = loadedControl.LoadControl(theRegisteredControl.ascx_source)
+                        loadedControl.LoadControl(theRegisteredControl.ascx_source)
                         Dim controlSettings = ControlSetting.GetControlSettings(theNodeControl.node_control_id)
                         Dim theControlSetting As ControlSetting = Nothing
                         Dim content As String = theNodeControl.content_html
@@ -320,7 +319,7 @@ Namespace BLL
                     Dim controlSettings = ControlSetting.GetControlSettings(theNodeControl.node_control_id)
                     Dim theControlSetting As ControlSetting = Nothing
                     For Each theControlSetting In controlSettings
-                        Dim returnControlSettingKey = ControlSetting.InsertControlSetting(import_node_control_id, theControlSetting.property_name, theControlSetting.value, True)
+                        ControlSetting.InsertControlSetting(import_node_control_id, theControlSetting.property_name, theControlSetting.value, True)
                     Next
                 Next
                 returnValue = True
@@ -341,7 +340,7 @@ Namespace BLL
                     Dim nodeControls = NodeControl.GetNodeControlsByNodeID(node_id, thePublish.publish_id)
                     Dim theNodeControl As NodeControl = Nothing
                     For Each theNodeControl In nodeControls
-                        Dim success = NodeControl.DeleteNodeControl(theNodeControl.node_control_id)
+                        NodeControl.DeleteNodeControl(theNodeControl.node_control_id)
                     Next
                     returnValue = True
                 End If
