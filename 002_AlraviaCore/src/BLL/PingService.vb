@@ -63,10 +63,9 @@ Namespace BLL
                 request.params.Add(New XmlRpcValue(Alravia.Core.UI.Groove.admin_root.name, XmlRpcValue.ValueType.STRING))
                 request.params.Add(New XmlRpcValue(url.ToString, XmlRpcValue.ValueType.STRING))
 
-                Dim u As New Uri(service, UriKind.Absolute)
                 ' The response is not inspected, so a reply reporting an error still counts as a
                 ' ping.
-                Dim response As XmlRpcResponse = request.Send(u)
+                request.Send(New Uri(service, UriKind.Absolute))
             Catch ex As Exception
                 ' Failures are only visible when logging is enabled.
                 If ConfigurationBase.EnableLogging Then EventLogger.Write(String.Format("Failed to ping {0} - {1}", service, ex.Message), "PingService.Exectue", True)

@@ -139,7 +139,7 @@ Namespace BLL
             Dim item As Node = Nothing
             For Each item In nodes
                 ' The copy result is ignored, so a failed copy still returns the new id.
-                Dim x As Boolean = NodeControl.CopyCurrentPublishNodeControlsToWorkingPublish(item.node_id)
+                NodeControl.CopyCurrentPublishNodeControlsToWorkingPublish(item.node_id)
             Next
 
             Return retVal
@@ -303,7 +303,7 @@ Namespace BLL
             Dim pend As List(Of Publish) = GetPendingPublishesDateQualifiedToPublish(root_id)
             Dim item As Publish = Nothing
             For Each item In pend
-                Dim x As Boolean = SetPendingPublishToCurrentPublish(item.publish_id)
+                SetPendingPublishToCurrentPublish(item.publish_id)
             Next
         End Sub
 

@@ -238,9 +238,8 @@ Namespace BLL
         End Function
 
         Public Shared Function ExecutePublishTask(ByVal publish_task_id As Integer) As Boolean
-            Dim pt As PublishTask = GetPublishTask(publish_task_id)
             ' If GetPublishTask returns Nothing, this call throws NullReferenceException.
-            Return pt.Execute
+            Return GetPublishTask(publish_task_id).Execute
         End Function
 
         ''' <summary>
@@ -403,7 +402,7 @@ Namespace BLL
         Public Function RemoveParameter(ByVal name As String) As Boolean
             Dim params As Dictionary(Of String, Object) = GetParametersCollectionFromDelimitedParameterString(Me.parameter_list)
             If params.ContainsKey(name) Then
-                Dim rv As Boolean = params.Remove(name)
+                params.Remove(name)
             End If
 
             Me.parameter_list = GetDelimitedParameterStringFromParameterDictionary(params)
