@@ -239,8 +239,7 @@ Public Class Root
     End Function
 
     Public Shared Function HasLayoutNodes(ByVal root_id As Int32) As Boolean
-        Dim has_nodes As Boolean = (Node.GetLayoutNodes(root_id).Count > 0)
-        Return has_nodes
+        Return Node.GetLayoutNodes(root_id).Count > 0
     End Function
 
     Public Function HasNodesManagedByPublish() As Boolean
@@ -248,8 +247,7 @@ Public Class Root
     End Function
 
     Public Shared Function HasNodesManagedByPublish(ByVal root_id As Int32) As Boolean
-        Dim has_nodes As Boolean = (Node.GetNodesManagedByPublish(root_id).Count > 0)
-        Return has_nodes
+        Return Node.GetNodesManagedByPublish(root_id).Count > 0
     End Function
 
 

@@ -251,8 +251,7 @@ Namespace BLL
 
     #Region "Custom Code"
     Public Function BundleCSS() As Boolean
-            Dim success As Boolean 
-           Return success
+           Return False
         End Function
         
     Public Shared Function BundleCSS(theme_id As Integer) As Boolean
