@@ -308,8 +308,7 @@ Namespace BLL
             Dim contains_item As Boolean = False
             Dim i As Integer = 0
             Do While i < keyvalue.Value.Count And Not contains_item
-                Dim mypath As String = keyvalue.Value(i).path
-                If String.Equals(mypath, csspath) Then
+                If String.Equals(keyvalue.Value(i).path, csspath) Then
                     contains_item = True
                 Else
                     i += 1
@@ -326,7 +325,6 @@ Namespace BLL
             '  check if it's already in a container.....
             Dim container As List(Of ThemeCSSStyleSheet) = Nothing
             Dim item As ThemeCSSStyleSheet = Nothing
-            Dim i As Integer = 0
             For Each container In stylesheets.Values
 
                 '  look for a stylesheet that has that path
@@ -435,7 +433,6 @@ Namespace BLL
         ''' with "&lt;!--[if IE 7]&gt;".
         ''' </summary>
         Public Function GetHeaderHtml() As String Implements ICSSManifest.GetHeaderHtml
-            Dim result As String = String.Empty
             Dim group As KeyValuePair(Of String, List(Of ThemeCSSStyleSheet)) = Nothing
             Dim sb As New Text.StringBuilder
             sb.Append(String.Format("{0}", vbCrLf))
@@ -511,14 +508,9 @@ Namespace BLL
                 End If
             Next
             sb.Append(String.Format("{0}", vbCrLf))
-            result = sb.ToString
-            Return result
+            Return sb.ToString
         End Function
         Private Function GetHtmlLinkTag(ByVal href As String) As String
-            Dim app As String = context.Request.ApplicationPath
-            If app = "/" Then
-                app = String.Empty
-            End If
             Return String.Format( _
             "<link rel=""stylesheet"" type=""text/css"" href=""{0}"" />", _
             GetVirtualPath(href))
@@ -554,7 +546,6 @@ Namespace BLL
         ''' </summary>
         Public Function GetConditionStylesheetGroupContentsByQueryStringGroupKey( _
             ByVal qs_key As String) As String Implements ICSSManifest.GetConditionStylesheetGroupContentsByQueryStringGroupKey
-            Dim result As String = String.Empty
             Dim sheets As List(Of ThemeCSSStyleSheet) = _
                 GetConditionByQueryStringGroupKey(qs_key)
 
@@ -569,9 +560,8 @@ Namespace BLL
                     sb.Append(vbCrLf)
                 End If
             Next
-            result = sb.ToString
 
-            Return result
+            Return sb.ToString
 
         End Function
         ''' <summary>
@@ -625,7 +615,6 @@ Namespace BLL
         ''' </summary>
         Public Function SaveManifest() As Boolean
             Try
-                Dim result As Boolean = False
                 '  currently this works by replacing the xml document in physical 
                 '  object, always, 
                 Dim sb As New Text.StringBuilder
@@ -669,8 +658,7 @@ Namespace BLL
                 Dim cssdocxml As New XmlDocument
                 cssdocxml.LoadXml(sb.ToString)
                 cssdocxml.Save(path)
-                result = True
-                Return result
+                Return True
             Catch ex As Exception
                 ' error occured on save manifest...return false
                 Return False

@@ -42,13 +42,11 @@ Namespace BLL
 
 #Region " Public Methods "
         Public Function ToXmlString() As String
-            Dim request As HttpRequest = HttpContext.Current.Request
             If String.IsNullOrEmpty(media) Then
                 Return String.Format( _
                             "<stylesheet href=""{0}"" />", _
                             href)
             Else
-                Dim context As HttpContext = HttpContext.Current
                 Return String.Format( _
                     "<stylesheet href=""{0}"" media=""{1}"" />", _
                     href, _
