@@ -310,8 +310,8 @@ Public Class Root
                 ' try to find one and set the root to this node
                 Dim template As BLL.MasterTemplate = BLL.MasterTemplate.GetEmbeddedControlsMasterTemplate()
                 Dim core_component_id As Integer = Globals.Settings.Components("Core").component_id
-                Dim node_id As Integer = Node.InsertNode(0, root_id, 1, core_component_id, template.master_template_id, 0, _
-                Globals.Settings.Components("Core").component_id, 8, 0, "Embedded Controls", _
+                Dim node_id As Integer = Node.InsertNode(0, root_id, NodeType.WebPage, core_component_id, template.master_template_id, 0, _
+                Globals.Settings.Components("Core").component_id, ChildSortType.ManualNodesInsertedLast, 0, "Embedded Controls", _
                 Nothing, "Embedded Controls", Nothing, Nothing, Nothing, Nothing, "Embedded Controls", Nothing, Nothing, _
                 Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, DateTime.MinValue, Nothing, Nothing, Nothing, _
                 False, False, False, False, True, False, Nothing, 0.5, "m")
