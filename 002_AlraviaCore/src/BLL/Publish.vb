@@ -246,10 +246,10 @@ Namespace BLL
         '''    Also update the pending publish to be the current one
         ''' </summary>
         Public Shared Function SetPendingPublishToCurrentPublish(ByVal publish_id As Integer) As Boolean
-            Dim pubpub As Publish = GetPublish(publish_id)
-            Dim rootid As Integer = pubpub.root_id
+            Dim pendingPub As Publish = GetPublish(publish_id)
+            Dim rootid As Integer = pendingPub.root_id
 
-            Dim currentPub As Publish = GetCurrentPublish(pubpub.root_id)
+            Dim currentPub As Publish = GetCurrentPublish(pendingPub.root_id)
 
             Dim publishMasterPageTask As PublishTask = Nothing
             currentPub.publish_type = "a"
@@ -269,8 +269,8 @@ Namespace BLL
                     End If
                     task.Execute()
                 Next
-                pubpub.publish_type = "c"
-                retVal = pubpub.Update()
+                pendingPub.publish_type = "c"
+                retVal = pendingPub.Update()
             End If
 
             If Not publishMasterPageTask Is Nothing Then
