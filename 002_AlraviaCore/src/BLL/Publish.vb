@@ -139,7 +139,7 @@ Namespace BLL
             Dim item As Node = Nothing
             For Each item In nodes
                 ' The copy result is ignored, so a failed copy still returns the new id.
-                Dim x As Boolean = NodeControl.CopyCurrentPublishNodeControlsToWorkingPublish(item.node_id)
+                NodeControl.CopyCurrentPublishNodeControlsToWorkingPublish(item.node_id)
             Next
 
             Return retVal
@@ -246,10 +246,10 @@ Namespace BLL
         '''    Also update the pending publish to be the current one
         ''' </summary>
         Public Shared Function SetPendingPublishToCurrentPublish(ByVal publish_id As Integer) As Boolean
-            Dim pubpub As Publish = GetPublish(publish_id)
-            Dim rootid As Integer = pubpub.root_id
+            Dim pendingPub As Publish = GetPublish(publish_id)
+            Dim rootid As Integer = pendingPub.root_id
 
-            Dim currentPub As Publish = GetCurrentPublish(pubpub.root_id)
+            Dim currentPub As Publish = GetCurrentPublish(pendingPub.root_id)
 
             Dim publishMasterPageTask As PublishTask = Nothing
             currentPub.publish_type = "a"
@@ -269,8 +269,8 @@ Namespace BLL
                     End If
                     task.Execute()
                 Next
-                pubpub.publish_type = "c"
-                retVal = pubpub.Update()
+                pendingPub.publish_type = "c"
+                retVal = pendingPub.Update()
             End If
 
             If Not publishMasterPageTask Is Nothing Then
@@ -303,7 +303,7 @@ Namespace BLL
             Dim pend As List(Of Publish) = GetPendingPublishesDateQualifiedToPublish(root_id)
             Dim item As Publish = Nothing
             For Each item In pend
-                Dim x As Boolean = SetPendingPublishToCurrentPublish(item.publish_id)
+                SetPendingPublishToCurrentPublish(item.publish_id)
             Next
         End Sub
 
