@@ -156,14 +156,14 @@ Namespace HttpHandlers
         ''' }", "a{ color:red; }", "a{ color:red;}" and finally "a{ color:red}".
         ''' </summary>
         Private Shared Function StripWhitespace(ByVal body As String) As String
-            body = body.Replace("  ", ChrW(32))
+            body = body.Replace("  ", " ")
             body = body.Replace(Environment.NewLine, String.Empty)
-            body = body.Replace(ChrW(9), String.Empty)
-            body = body.Replace(ChrW(32) & "{", "{")
-            body = body.Replace(ChrW(32) & ":", ":")
-            body = body.Replace(":" & ChrW(32), ":")
-            body = body.Replace("," & ChrW(32), ",")
-            body = body.Replace(";" & ChrW(32), ";")
+            body = body.Replace(vbTab, String.Empty)
+            body = body.Replace(" {", "{")
+            body = body.Replace(" :", ":")
+            body = body.Replace(": ", ":")
+            body = body.Replace(", ", ",")
+            body = body.Replace("; ", ";")
             body = body.Replace(";}", "}")
 
             body = System.Text.RegularExpressions.Regex.Replace(body, _

@@ -32,10 +32,10 @@ Namespace HttpHandlers
 
                 For Each current_node In nodes
 
-                    ' And evaluates every condition. Only type-1 nodes that are displayed, already
+                    ' And evaluates every condition. Only web page nodes that are displayed, already
                     ' published, not archived, not layouts and with a priority above zero are
                     ' listed.
-                    If (current_node.node_type_id = 1) And _
+                    If (current_node.node_type_id = NodeType.WebPage) And _
                     current_node.display And _
                     (current_node.publish_date <= DateTime.Now()) And _
                     (Not current_node.archived) And _

@@ -154,14 +154,14 @@ Namespace UI
         Public Shared Function GetFullDirectoryTree(ByVal path As String) As String()
             ' The order is post-order: each subdirectory's tree comes before its parent, and the
             ' starting path is always last. For A containing B containing C the result is A\B\C,
-            ' A\B, A. Hidden directories (attribute bit 2) and names starting with "_vti" are
+            ' A\B, A. Hidden directories and names starting with "_vti" are
             ' skipped together with everything below them.
             Dim list As New List(Of String)
             If System.IO.Directory.GetDirectories(path).Count > 0 Then
                 Dim subdir As String = String.Empty
                 For Each subdir In System.IO.Directory.GetDirectories(path)
                     Dim di As New System.IO.DirectoryInfo(subdir)
-                    If (di.Attributes And 2) <> 2 And Not (di.Name.StartsWith("_vti")) Then
+                    If (di.Attributes And System.IO.FileAttributes.Hidden) <> System.IO.FileAttributes.Hidden And Not (di.Name.StartsWith("_vti")) Then
                         list.AddRange(GetFullDirectoryTree(subdir))
                     End If
                 Next
