@@ -23,7 +23,6 @@ Namespace HttpHandlers
                 Dim server_name As String = context.Request.ServerVariables("SERVER_NAME")
                 Dim site_root As Root = Root.GetRootByDomainName(server_name)
                 Dim nodes As List(Of BLL.Node) = Node.GetNodes(site_root.root_id)
-                Dim lastmod As DateTime
                 Dim changefreq As String = String.Empty
                 Dim sitemap_change_frequency As String = String.Empty
 
@@ -55,19 +54,19 @@ Namespace HttpHandlers
                         ' The stored frequency is one letter compared with the first letter of
                         ' each enum name. With no match, changefreq stays empty and an empty
                         ' element is still written.
-                        If (sitemap_change_frequency = SitemapChangeFrequency.daily.ToString.Substring("0", 1)) Then
+                        If (sitemap_change_frequency = SitemapChangeFrequency.daily.ToString.Substring(0, 1)) Then
                             changefreq = "daily"
-                        ElseIf (sitemap_change_frequency = SitemapChangeFrequency.hourly.ToString.Substring("0", 1)) Then
+                        ElseIf (sitemap_change_frequency = SitemapChangeFrequency.hourly.ToString.Substring(0, 1)) Then
                             changefreq = "hourly"
-                        ElseIf (sitemap_change_frequency = SitemapChangeFrequency.weekly.ToString.Substring("0", 1)) Then
+                        ElseIf (sitemap_change_frequency = SitemapChangeFrequency.weekly.ToString.Substring(0, 1)) Then
                             changefreq = "weekly"
-                        ElseIf (sitemap_change_frequency = SitemapChangeFrequency.monthly.ToString.Substring("0", 1)) Then
+                        ElseIf (sitemap_change_frequency = SitemapChangeFrequency.monthly.ToString.Substring(0, 1)) Then
                             changefreq = "monthly"
-                        ElseIf (sitemap_change_frequency = SitemapChangeFrequency.never.ToString.Substring("0", 1)) Then
+                        ElseIf (sitemap_change_frequency = SitemapChangeFrequency.never.ToString.Substring(0, 1)) Then
                             changefreq = "never"
-                        ElseIf (sitemap_change_frequency = SitemapChangeFrequency.yearly.ToString.Substring("0", 1)) Then
+                        ElseIf (sitemap_change_frequency = SitemapChangeFrequency.yearly.ToString.Substring(0, 1)) Then
                             changefreq = "yearly"
-                        ElseIf (sitemap_change_frequency = SitemapChangeFrequency.always.ToString.Substring("0", 1)) Then
+                        ElseIf (sitemap_change_frequency = SitemapChangeFrequency.always.ToString.Substring(0, 1)) Then
                             changefreq = "always"
                         End If
 
@@ -77,8 +76,7 @@ Namespace HttpHandlers
                         ' used, e.g. 0.5 gives "0.5" and 0.25 gives "0.25".
                         priority = "1.0"
                         If current_node.sitemap_url_priority < 1 Then
-                            Dim i As Double = current_node.sitemap_url_priority
-                            priority = i.ToString(System.Globalization.CultureInfo.InvariantCulture).PadLeft(3, "0")
+                            priority = current_node.sitemap_url_priority.ToString(System.Globalization.CultureInfo.InvariantCulture).PadLeft(3, "0")
                         End If
                         writer.WriteElementString("priority", priority)
                         writer.WriteEndElement()

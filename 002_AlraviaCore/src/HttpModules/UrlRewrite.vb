@@ -48,7 +48,7 @@ Namespace HttpModules
                 Catch ex As Exception
                     If (Globals.Settings.EnableLogging) Then
                         Dim cp As String = String.Format("/default.aspx?node={0}{1}", n.node_id.ToString, GetQueryString(context))
-                        EventLogger.Write(String.Concat(path_info.ToString, " -> ", cp, " (", ex.Message, ")"), "UrlRewrite", True)
+                        EventLogger.Write(String.Concat(path_info, " -> ", cp, " (", ex.Message, ")"), "UrlRewrite", True)
                     End If
                 End Try
             End If

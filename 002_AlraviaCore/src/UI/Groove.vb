@@ -436,7 +436,7 @@ Namespace UI
         ''' </summary>
         Public Shared ReadOnly Property server_name As String
             Get
-                Return Web.HttpContext.Current.Request.Url.Host.ToString
+                Return Web.HttpContext.Current.Request.Url.Host
             End Get
         End Property
 
