@@ -8,7 +8,7 @@ Namespace UI
     ''' Clubhouse helper class
     ''' </summary>
     Public Class Groove
-        Private Shared ReadOnly urls_regex As New Regex("http://([\w+?\.\w+])+([a-zA-Z0-9\~\!\@\#\$\%\^\&amp;\*\(\)_\-\=\+\\\/\?\.\:\;\'\,]*)?", RegexOptions.IgnoreCase)
+        Private Shared ReadOnly urls_regex As New Regex("http://([\w+?\.\w+])+([a-zA-Z0-9\~\!\@\#\$\%\^\&\*\(\)_\-\=\+\\\/\?\.\:\;\'\,]*)?", RegexOptions.IgnoreCase)
 
 #Region "methods - utils"
 
@@ -405,7 +405,7 @@ Namespace UI
 
 #End Region
 
-#Region "propeties - admin constants"
+#Region "properties - admin constants"
 
         ''' <summary>
         ''' Returns the admin root's components except "core", compared without regard to case or
