@@ -1,5 +1,5 @@
 -- Alravia Core schema for MariaDB 10.11 (stand-in for the SQL Server schema the
--- Sql*DataProvider classes call). Tables follow shared notes stored-procedures.md section 5.
+-- Sql*DataProvider classes call).
 -- Every table carries the audit columns created_date, last_modified_date, last_modified_by.
 -- Relations are soft (no FOREIGN KEY constraints). Note: `ssl` is a reserved word in MariaDB.
 --
