@@ -10,7 +10,7 @@ Public Class Trackback
     Public Shared Function Send(ByVal message As TrackbackMessage) As Boolean
         ' A disabled trackback returns False before the argument check, so callers fall back to
         ' pingback.
-        If Not ConfigurationBase.APIs.SettingsItem("trackback").expose Then
+        If Not ConfigurationBase.APIs.APIItem("trackback").expose Then
             Return False
         End If
 

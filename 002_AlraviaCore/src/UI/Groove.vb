@@ -355,7 +355,7 @@ Namespace UI
         Public Shared Function GetTrackbackHandlerLink(ByVal permaid As Guid) As String
             ' The configured trackback URL gets "?permid=" appended, so it must not already
             ' contain a query string. The Guid uses its default hyphenated format.
-            Return String.Format("{0}?permid={1}", ConfigurationBase.GetTranslatedConfigurationUrl(ConfigurationBase.APIs.SettingsItem("trackback").Value), permaid.ToString)
+            Return String.Format("{0}?permid={1}", ConfigurationBase.GetTranslatedConfigurationUrl(ConfigurationBase.APIs.APIItem("trackback").Value), permaid.ToString)
         End Function
 
         Private Shared ReadOnly trackbackLinkRegex As New System.Text.RegularExpressions.Regex("trackback:ping=""([^""]+)""", Text.RegularExpressions.RegexOptions.IgnoreCase Or Text.RegularExpressions.RegexOptions.Compiled)

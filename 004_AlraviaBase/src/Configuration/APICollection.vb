@@ -18,7 +18,7 @@ Namespace Configuration
         ''' The index is passed to the key overload of BaseGet, so it is matched against Name, not
         ''' used as a position. An unknown name returns Nothing.
         ''' </summary>
-        Default ReadOnly Property SettingsItem(ByVal index As Object) As APIElement
+        Default ReadOnly Property APIItem(ByVal index As Object) As APIElement
             Get
                 Return DirectCast(Me.BaseGet(index), APIElement)
             End Get
