@@ -23,7 +23,7 @@ Namespace DAL
         Public MustOverride Function GetNodes(root_id As Integer, include_layouts As Boolean) As List(Of NodeDetails)
         Public MustOverride Function GetDefaultNode(root_id As Integer) As NodeDetails
         Public MustOverride Function GetNodesByRootID(root_id As Integer, Optional display As Boolean = True, Optional display_in_menus As Boolean = True, Optional display_in_lists As Boolean = True) As List(Of NodeDetails)
-        Public MustOverride Function GetNodesByGroupID(group_id As Integer, only_dispalyable As Boolean) As List(Of NodeDetails)
+        Public MustOverride Function GetNodesByGroupID(group_id As Integer, only_displayable As Boolean) As List(Of NodeDetails)
         Public MustOverride Function GetNodesByMasterTemplate(master_template_id As Integer) As List(Of NodeDetails)
         Public MustOverride Function GetNodesByPublishDateRange(root_id As Integer, start_date As DateTime, end_date As DateTime) As List(Of NodeDetails)
         Public MustOverride Function GetNodesManagedByPublish(root_id As Integer) As List(Of NodeDetails)

@@ -12,11 +12,11 @@ Namespace DAL
 
 #Region "Public Abstract Methods"
 
-        Public MustOverride Function GetPingService(comment_id As Integer) As PingServiceDetails
+        Public MustOverride Function GetPingService(ping_service_id As Integer) As PingServiceDetails
         Public MustOverride Function GetPingServices() As List(Of PingServiceDetails)
         Public MustOverride Function InsertPingService(record As PingServiceDetails) As Integer
         Public MustOverride Function UpdatePingService(record As PingServiceDetails) As Boolean
-        Public MustOverride Function DeletePingService(comment_id As Integer) As Boolean
+        Public MustOverride Function DeletePingService(ping_service_id As Integer) As Boolean
 
 #End Region
 

@@ -50,7 +50,7 @@ Namespace DAL
             Dim objName As String = ConvertDBNullToString(reader("name"))
             Dim objDescription As String = ConvertDBNullToString(reader("description"))
             ' The website_key column supplies the fourth RootDetails constructor argument.
-            Dim objComments_key As Guid = reader("website_key")
+            Dim objWebsite_key As Guid = reader("website_key")
             Dim objAdmin_initial_root As Boolean = reader("admin_initial_root")
             Dim objDefault_node_id As Integer = ConvertDBNullToZeroInteger(reader("default_node_id"))
             Dim objChild_layout_node_id As Integer = ConvertDBNullToZeroInteger(reader("child_layout_node_id"))
@@ -66,7 +66,7 @@ Namespace DAL
                 objRoot_id _
                 , objName _
                 , objDescription _
-                , objComments_key _
+                , objWebsite_key _
                 , objAdmin_initial_root _
                 , objDefault_node_id _
                 , objChild_layout_node_id _

@@ -151,12 +151,12 @@ Namespace DAL.SqlClient
             End Using
         End Function
 
-        Public Overrides Function GetNodesByGroupID(group_id As Integer, only_dispalyable As Boolean) As System.Collections.Generic.List(Of NodeDetails)
+        Public Overrides Function GetNodesByGroupID(group_id As Integer, only_displayable As Boolean) As System.Collections.Generic.List(Of NodeDetails)
             Using cn As New SqlConnection(Me.ConnectionString)
                 Dim cmd As New SqlCommand("alravia_core_node_GetNodesByGroupID_sp", cn)
                 cmd.CommandType = Data.CommandType.StoredProcedure
                 cmd.Parameters.Add("@group_id", SqlDbType.Int).Value = group_id
-                cmd.Parameters.Add("@only_displayable", SqlDbType.Bit).Value = only_dispalyable
+                cmd.Parameters.Add("@only_displayable", SqlDbType.Bit).Value = only_displayable
                 cn.Open()
                 Return GetNodeDetailsCollectionFromReader(ExecuteReader(cmd))
             End Using
@@ -375,7 +375,7 @@ Namespace DAL.SqlClient
         End Function
 
         Public Overrides Function GetChildNodes(ByVal root_id As Integer, ByVal node_id As Integer, ByVal child_sort_type_id As Integer) As System.Collections.Generic.List(Of NodeDetails)
-            Dim test As String
+            Dim sql As String
 
             Using cn As New SqlConnection(Me.ConnectionString)
                 Dim parent_id As String = "=" & node_id.ToString
@@ -386,8 +386,8 @@ Namespace DAL.SqlClient
                     parent_id = " IS NULL AND layout=0"
                 End If
 
-                test = String.Format("SELECT * FROM alravia_node_tbl (NOLOCK) WHERE archived=0 AND root_id={0} AND parent_id{1} ORDER BY " & GetChildNodeSortExpression(child_sort_type_id), root_id, parent_id)
-                Dim cmd As New SqlCommand(test, cn)
+                sql = String.Format("SELECT * FROM alravia_node_tbl (NOLOCK) WHERE archived=0 AND root_id={0} AND parent_id{1} ORDER BY " & GetChildNodeSortExpression(child_sort_type_id), root_id, parent_id)
+                Dim cmd As New SqlCommand(sql, cn)
                 cn.Open()
                 Return GetNodeDetailsCollectionFromReader(ExecuteReader(cmd))
             End Using
