@@ -150,7 +150,7 @@ Namespace DAL.SqlClient
 
                 connection.Open()
 
-                Dim rowsAffected As Integer = ExecuteNonQuery(command)
+                ExecuteNonQuery(command)
 
                 Return CType(command.Parameters("@comment_id").Value, Integer)
 

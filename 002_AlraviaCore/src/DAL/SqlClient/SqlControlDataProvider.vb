@@ -173,7 +173,7 @@ Namespace DAL.SqlClient
 
                 conn.Open()
 
-                Dim result As Integer = Me.ExecuteNonQuery(dbCommand)
+                Me.ExecuteNonQuery(dbCommand)
 
                 Return CInt(dbCommand.Parameters("@control_id").Value)
             End Using
@@ -276,7 +276,7 @@ Namespace DAL.SqlClient
 
                 conn.Open()
 
-                Dim result As Integer = Me.ExecuteNonQuery(dbCommand)
+                Me.ExecuteNonQuery(dbCommand)
 
                 ' Output parameters are filled only after the command has run, so this read must
                 ' stay after ExecuteNonQuery. If the procedure leaves @control_type_id NULL, CInt
@@ -385,7 +385,7 @@ Namespace DAL.SqlClient
 
                 conn.Open()
 
-                Dim result As Integer = Me.ExecuteNonQuery(dbCommand)
+                Me.ExecuteNonQuery(dbCommand)
 
                 Return CInt(dbCommand.Parameters("@node_control_setting_id").Value)
             End Using
@@ -723,7 +723,7 @@ Namespace DAL.SqlClient
                 dbCommand.Parameters.Add("@node_control_id", Data.SqlDbType.Int).Direction = Data.ParameterDirection.Output
                 conn.Open()
 
-                Dim result As Integer = Me.ExecuteNonQuery(dbCommand)
+                Me.ExecuteNonQuery(dbCommand)
                 ' The new id is read from the output parameter once execution is done. A NULL
                 ' @node_control_id makes CInt throw InvalidCastException.
                 Return CInt(dbCommand.Parameters("@node_control_id").Value)

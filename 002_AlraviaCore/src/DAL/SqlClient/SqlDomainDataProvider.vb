@@ -119,7 +119,7 @@ Public Class SqlDomainDataProvider
 
 			con.Open()
 
-			Dim rowsAffected As Integer = ExecuteNonQuery(cmd)
+			ExecuteNonQuery(cmd)
 			' Read only after the procedure has run; CInt throws InvalidCastException if the
 			' procedure leaves @domain_id as DBNull.
 			Return CInt(cmd.Parameters("@domain_id").Value)

@@ -555,7 +555,7 @@ Namespace DAL.SqlClient
 
                 ' The output parameter is filled only once the command has finished, so it is read
                 ' after the call. The default root_id of 0 is sent as 0, not as NULL.
-                Dim number_affected As Integer = ExecuteNonQuery(cmd)
+                ExecuteNonQuery(cmd)
                 Return cmd.Parameters("@nodecount").Value
             End Using
 
@@ -724,7 +724,7 @@ Namespace DAL.SqlClient
                 End With
 
                 cn.Open()
-                Dim number_affected As Integer = ExecuteNonQuery(cmd)
+                ExecuteNonQuery(cmd)
                 Return cmd.Parameters("@node_id").Value
             End Using
         End Function

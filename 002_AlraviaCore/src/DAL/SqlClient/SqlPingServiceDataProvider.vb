@@ -72,7 +72,7 @@ Namespace DAL.SqlClient
 
                 connection.Open()
 
-                Dim rowsAffected As Integer = ExecuteNonQuery(command)
+                ExecuteNonQuery(command)
 
                 ' An output value is filled in only after execution has finished, so it must be
                 ' read after ExecuteNonQuery and not before.

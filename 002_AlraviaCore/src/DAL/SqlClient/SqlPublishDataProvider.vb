@@ -127,7 +127,7 @@ Namespace DAL.SqlClient
 
                 connection.Open()
 
-                Dim rowsAffected As Integer = ExecuteNonQuery(command)
+                ExecuteNonQuery(command)
 
                 ' Read this only after ExecuteNonQuery; the value does not exist before the
                 ' command has run.
@@ -304,7 +304,7 @@ Namespace DAL.SqlClient
 
                 connection.Open()
 
-                Dim rowsAffected As Integer = ExecuteNonQuery(command)
+                ExecuteNonQuery(command)
 
                 ' The same rule as for publishes applies: read the output id only after execution.
                 Return command.Parameters("@publish_task_id").Value

@@ -124,7 +124,7 @@ Namespace DAL.SqlClient
 
                 connection.Open()
 
-                Dim rowsAffected As Integer = ExecuteNonQuery(command)
+                ExecuteNonQuery(command)
 
                 ' Valid only after ExecuteNonQuery has returned.
                 Return command.Parameters("@root_id").Value

@@ -193,12 +193,11 @@ Namespace DAL.SqlClient
 				End With
 
 
-				Dim rowsaffected As Integer
 				connection.Open()
 				' Output parameter values are filled in only after the command has run, so @tag_id
 				' must be read after this call. If the procedure leaves it unset, its value is
 				' DBNull and CInt throws InvalidCastException.
-				rowsaffected = ExecuteNonQuery(command)
+				ExecuteNonQuery(command)
 
 				' Return output param
 				Return CInt(command.Parameters("@tag_id").Value)
@@ -324,9 +323,8 @@ Namespace DAL.SqlClient
 					.Add("@bundle_id", SqlDbType.Int).Direction = ParameterDirection.Output
 				End With
 
-				Dim rowsaffected As Integer
 				connection.Open()
-				rowsaffected = ExecuteNonQuery(command)
+				ExecuteNonQuery(command)
 
 				' Return output param
 				Return CInt(command.Parameters("@bundle_id").Value)

@@ -116,7 +116,7 @@ Namespace DAL.SqlClient
 				connection.Open()
 				' @theme_id is read only after the command has run. If the procedure leaves it
 				' unset, it is DBNull and CInt throws InvalidCastException.
-				Dim rowsaffected As Integer = ExecuteNonQuery(command)
+				ExecuteNonQuery(command)
 
 				' Return output param
 				Return CInt(command.Parameters("@theme_id").Value)
