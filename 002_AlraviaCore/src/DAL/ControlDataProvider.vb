@@ -235,7 +235,7 @@ Namespace DAL
 
             ' content_html is cast with CType rather than the string helper, so a NULL value
             ' throws InvalidCastException. This column must always be non-NULL.
-            Return New Alravia.Core.DAL.NodeControlHtmlDetails(DataObject.ConvertDBNullToZeroInteger(reader("node_control_id")), _
+            Return New NodeControlHtmlDetails(DataObject.ConvertDBNullToZeroInteger(reader("node_control_id")), _
           CType(reader("content_html"), String), _
           CType(reader("created_date"), Date), _
           CType(reader("last_modified_date"), Date), _

@@ -162,7 +162,7 @@ Namespace DAL
             ' Null ids and counts become 0, so a null parent_id and a stored 0 look the same to
             ' callers.
             Dim node_id As Integer = ConvertDBNullToZeroInteger(reader("node_id"))
-            Dim parent_id As Integer = ConvertDBNullToZeroInteger((reader("parent_id")))
+            Dim parent_id As Integer = ConvertDBNullToZeroInteger(reader("parent_id"))
             Dim root_id As Integer = ConvertDBNullToZeroInteger(reader("root_id"))
             Dim node_type_id As Integer = ConvertDBNullToZeroInteger(reader("node_type_id"))
             Dim component_id As Integer = ConvertDBNullToZeroInteger(reader("component_id"))
@@ -319,7 +319,7 @@ Namespace DAL
                 End If
             Next
 
-            Return xmldoc.InnerXml.ToString()
+            Return xmldoc.InnerXml
         End Function
 
 #End Region
