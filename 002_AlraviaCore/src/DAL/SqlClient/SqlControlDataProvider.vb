@@ -197,9 +197,7 @@ Namespace DAL.SqlClient
 
                 ' The result is True only when the reported row count is exactly 1. Zero, meaning
                 ' no matching control_id, or more than one both give False.
-                Dim result As Boolean = (Me.ExecuteNonQuery(dbCommand) = 1)
-
-                Return result
+                Return (Me.ExecuteNonQuery(dbCommand) = 1)
             End Using
         End Function
 
@@ -214,9 +212,7 @@ Namespace DAL.SqlClient
 
                 ' False means the reported row count was not exactly 1, for example when no
                 ' control has this id.
-                Dim result As Boolean = Me.ExecuteNonQuery(dbCommand) = 1
-
-                Return result
+                Return (Me.ExecuteNonQuery(dbCommand) = 1)
             End Using
         End Function
 
@@ -299,9 +295,7 @@ Namespace DAL.SqlClient
 
                 conn.Open()
 
-                Dim result As Boolean = (Me.ExecuteNonQuery(dbCommand) = 1)
-
-                Return result
+                Return (Me.ExecuteNonQuery(dbCommand) = 1)
             End Using
         End Function
 
@@ -315,9 +309,7 @@ Namespace DAL.SqlClient
                 conn.Open()
 
                 ' False whenever the reported row count differs from 1.
-                Dim result As Boolean = Me.ExecuteNonQuery(dbCommand) = 1
-
-                Return result
+                Return (Me.ExecuteNonQuery(dbCommand) = 1)
             End Using
         End Function
 
@@ -405,9 +397,7 @@ Namespace DAL.SqlClient
                 conn.Open()
 
                 ' True only for a row count of exactly 1.
-                Dim result As Boolean = (Me.ExecuteNonQuery(dbCommand) = 1)
-
-                Return result
+                Return (Me.ExecuteNonQuery(dbCommand) = 1)
             End Using
         End Function
 
@@ -429,9 +419,7 @@ Namespace DAL.SqlClient
                 conn.Open()
 
                 ' True only when the reported row count is exactly 1.
-                Dim result As Boolean = (Me.ExecuteNonQuery(dbCommand) = 1)
-
-                Return result
+                Return (Me.ExecuteNonQuery(dbCommand) = 1)
             End Using
         End Function
 
@@ -445,9 +433,7 @@ Namespace DAL.SqlClient
                 conn.Open()
 
                 ' False whenever the reported row count differs from 1.
-                Dim result As Boolean = Me.ExecuteNonQuery(dbCommand) = 1
-
-                Return result
+                Return (Me.ExecuteNonQuery(dbCommand) = 1)
             End Using
         End Function
 
@@ -700,8 +686,7 @@ Namespace DAL.SqlClient
                 Dim reader = Me.ExecuteReader(dbCommand)
                 ' The list has to be built inside the Using block, because the reader reads from
                 ' the still-open connection.
-                Dim results As List(Of NodeControlDetails) = GetNodeControlDetailsCollectionFromReader(reader)
-                Return results
+                Return GetNodeControlDetailsCollectionFromReader(reader)
             End Using
         End Function
 
@@ -751,8 +736,7 @@ Namespace DAL.SqlClient
                 conn.Open()
 
                 ' True only when the reported row count is exactly 1.
-                Dim result As Boolean = (Me.ExecuteNonQuery(dbCommand) = 1)
-                Return result
+                Return (Me.ExecuteNonQuery(dbCommand) = 1)
             End Using
         End Function
 
@@ -766,9 +750,7 @@ Namespace DAL.SqlClient
                 conn.Open()
 
                 ' False whenever the reported row count differs from 1.
-                Dim result As Boolean = Me.ExecuteNonQuery(dbCommand) = 1
-
-                Return result
+                Return (Me.ExecuteNonQuery(dbCommand) = 1)
             End Using
         End Function
 
@@ -809,8 +791,7 @@ Namespace DAL.SqlClient
 
                 ' The procedure's result is read as one scalar, and ConvertDBNullToString turns
                 ' that value into the returned String.
-                Dim result As String = ConvertDBNullToString(Me.ExecuteScalar(dbCommand))
-                Return result
+                Return ConvertDBNullToString(Me.ExecuteScalar(dbCommand))
             End Using
         End Function
 
@@ -851,9 +832,7 @@ Namespace DAL.SqlClient
                 conn.Open()
 
                 ' True only for a row count of exactly 1.
-                Dim result As Boolean = (Me.ExecuteNonQuery(dbCommand) = 1)
-
-                Return result
+                Return (Me.ExecuteNonQuery(dbCommand) = 1)
             End Using
         End Function
 
@@ -867,9 +846,7 @@ Namespace DAL.SqlClient
                 conn.Open()
 
                 ' False whenever the reported row count differs from 1.
-                Dim result As Boolean = Me.ExecuteNonQuery(dbCommand) = 1
-
-                Return result
+                Return (Me.ExecuteNonQuery(dbCommand) = 1)
             End Using
         End Function
 

@@ -220,13 +220,12 @@ Namespace DAL.SqlClient
         ''' publish_date first.
         ''' </summary>
         Public Overrides Function GetNodesByTagFilter(ByVal root_id As Integer, ByVal tag_filter As String, displayOnly As Boolean) As System.Collections.Generic.List(Of NodeDetails)
-            Dim filter As String = tag_filter 'We'll use this for string replacing
             Dim sql, subQuery, displayOnlyWhere As String
             Dim tagList As New List(Of String)
             Dim tagParams As New List(Of SqlParameter)
 
             'First we extract the tags that we're going to seearch on
-            Dim aryExprs As String() = filter.Split(" ")
+            Dim aryExprs As String() = tag_filter.Split(" ")
             Dim tagCString As String = ""
             For Each s As String In aryExprs
                 If Not s.Contains("+") Then
