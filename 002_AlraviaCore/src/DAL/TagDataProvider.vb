@@ -106,7 +106,7 @@ Namespace DAL
 		' singleton reference to the data provider
 		Private Shared _Instance As TagDataProvider = Nothing
 		' return the data provider.
-		Public Shared Shadows Function Instance() As TagDataProvider
+		Public Shared Function Instance() As TagDataProvider
 
 			If _Instance Is Nothing Then
 				' System.Type.GetType returns Nothing for a name it cannot resolve; outside this

@@ -71,7 +71,7 @@ Namespace DAL
 		' singleton reference to the data provider
 		Private Shared _Instance As ThemeDataProvider = Nothing
 		' return the data provider.
-		Public Shared Shadows Function Instance() As ThemeDataProvider
+		Public Shared Function Instance() As ThemeDataProvider
 
 			If _Instance Is Nothing Then
 				' The configured ProviderType must resolve through System.Type.GetType and name a
