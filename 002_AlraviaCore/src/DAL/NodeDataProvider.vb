@@ -23,7 +23,7 @@ Namespace DAL
         Public MustOverride Function GetNodes(root_id As Integer, include_layouts As Boolean) As List(Of NodeDetails)
         Public MustOverride Function GetDefaultNode(root_id As Integer) As NodeDetails
         Public MustOverride Function GetNodesByRootID(root_id As Integer, Optional display As Boolean = True, Optional display_in_menus As Boolean = True, Optional display_in_lists As Boolean = True) As List(Of NodeDetails)
-        Public MustOverride Function GetNodesByGroupID(group_id As Integer, only_dispalyable As Boolean) As List(Of NodeDetails)
+        Public MustOverride Function GetNodesByGroupID(group_id As Integer, only_displayable As Boolean) As List(Of NodeDetails)
         Public MustOverride Function GetNodesByMasterTemplate(master_template_id As Integer) As List(Of NodeDetails)
         Public MustOverride Function GetNodesByPublishDateRange(root_id As Integer, start_date As DateTime, end_date As DateTime) As List(Of NodeDetails)
         Public MustOverride Function GetNodesManagedByPublish(root_id As Integer) As List(Of NodeDetails)
@@ -162,7 +162,7 @@ Namespace DAL
             ' Null ids and counts become 0, so a null parent_id and a stored 0 look the same to
             ' callers.
             Dim node_id As Integer = ConvertDBNullToZeroInteger(reader("node_id"))
-            Dim parent_id As Integer = ConvertDBNullToZeroInteger((reader("parent_id")))
+            Dim parent_id As Integer = ConvertDBNullToZeroInteger(reader("parent_id"))
             Dim root_id As Integer = ConvertDBNullToZeroInteger(reader("root_id"))
             Dim node_type_id As Integer = ConvertDBNullToZeroInteger(reader("node_type_id"))
             Dim component_id As Integer = ConvertDBNullToZeroInteger(reader("component_id"))
@@ -319,7 +319,7 @@ Namespace DAL
                 End If
             Next
 
-            Return xmldoc.InnerXml.ToString()
+            Return xmldoc.InnerXml
         End Function
 
 #End Region
