@@ -107,11 +107,11 @@ Namespace UserControls
                 txt_external_url.Text = cn.external_url
                 ddl_link_target.SelectedValue = cn.external_target
             End If
-            If cn.node_type_id = 4 Then
+            If cn.node_type_id = NodeType.LocalFile Then
                 fld_external.Visible = True
                 lbl_txt_external_url.Text = "Enter the virtual path for the local file"
                 lbl_external_example.Text = "example: /Documents/Site/Contact.pdf"
-            ElseIf cn.node_type_id = 3 Then
+            ElseIf cn.node_type_id = NodeType.ExternalUrl Then
                 fld_external.Visible = True
                 lbl_txt_external_url.Text = "Enter the external url"
                 lbl_external_example.Text = "example: www.sample-company.example"

@@ -276,10 +276,10 @@ Partial Public Class Site_PageSettings
 
         '++++++++++++++++++++++++++++++++
         '+++ Hide things From Groups +++
-        If n.node_type_id <> 1 Then
+        If n.node_type_id <> NodeType.WebPage Then
             chk_managed_on_publish.Visible = False
             div_meta.Visible = False
-            If Not (n.node_type_id = 4 Or n.node_type_id = 3) Then
+            If Not (n.node_type_id = NodeType.LocalFile Or n.node_type_id = NodeType.ExternalUrl) Then
                 'hide anchors
                 div_anchor.Visible = False
             End If

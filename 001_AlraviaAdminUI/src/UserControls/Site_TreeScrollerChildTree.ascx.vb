@@ -20,8 +20,8 @@ Public Class Site_TreeScrollerChildTree : Inherits AdminNavControlBase
     Private Sub BindControl()
         If ref_node Is Nothing = False Then
             Dim sort_type As Integer = 0
-            ' Top-level nodes use sort type 8. Others use their parent's child sort setting.
-            If ref_node.parent_id = 0 Then sort_type = 8 Else sort_type = ref_node.parent_node.child_sort_type_id
+            ' Top-level nodes use ManualNodesInsertedLast. Others use their parent's child sort setting.
+            If ref_node.parent_id = 0 Then sort_type = BLL.ChildSortType.ManualNodesInsertedLast Else sort_type = ref_node.parent_node.child_sort_type_id
 
             Dim nodes = BLL.Node.GetChildNodes(Groove.admin_root.root_id, ref_node.parent_id, sort_type)
 
@@ -41,21 +41,21 @@ Public Class Site_TreeScrollerChildTree : Inherits AdminNavControlBase
             ' Hidden pages get an extra class, e.g. "folderNode nodisplay".
             If node.display = False Then nodiplay = " nodisplay"
 
-            ' Types outside 1 to 4 leave the icon unset.
+            ' Types outside WebPage to LocalFile leave the icon unset.
             Select Case node.node_type_id
-                Case 1
+                Case BLL.NodeType.WebPage
                     spn_icon.InnerHtml = "Webpage"
                     spn_icon.Attributes.Add("class", String.Format("webpageNode{0}", nodiplay))
 
-                Case 2
+                Case BLL.NodeType.Folder
                     spn_icon.InnerHtml = "Folder"
                     spn_icon.Attributes.Add("class", String.Format("folderNode{0}", nodiplay))
 
-                Case 3
+                Case BLL.NodeType.ExternalUrl
                     spn_icon.InnerHtml = "External Url"
                     spn_icon.Attributes.Add("class", String.Format("externalUrlNode{0}", nodiplay))
 
-                Case 4
+                Case BLL.NodeType.LocalFile
                     spn_icon.InnerHtml = "Local File"
                     spn_icon.Attributes.Add("class", String.Format("localFileNode{0}", nodiplay))
 
