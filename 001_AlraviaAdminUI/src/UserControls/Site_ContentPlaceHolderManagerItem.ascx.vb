@@ -204,15 +204,15 @@ Partial Public Class Site_ContentPlaceHolderManagerItem
 
     Protected Sub lb_call_editor_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim lb_call_editor As LinkButton = DirectCast(sender, LinkButton)
-        Dim ntc = CInt(lb_call_editor.CommandArgument)
+        Dim item_index = CInt(lb_call_editor.CommandArgument)
 
         ' This is valid only if BindControl in Page_Load rebuilt nodecontrols in the order used
         ' when the links were rendered.
-        Dim nc = nodecontrols(ntc)
+        Dim nc = nodecontrols(item_index)
 
         If nc IsNot Nothing Then
             ViewState("load_editor") = True
-            ViewState("editor_index") = ntc
+            ViewState("editor_index") = item_index
         End If
 
         BindControl()
@@ -220,19 +220,19 @@ Partial Public Class Site_ContentPlaceHolderManagerItem
 
     Protected Sub lb_sort_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim lb As LinkButton = DirectCast(sender, LinkButton)
-        Dim cph = NodeControl.GetNodeControl(lb.CommandArgument)
+        Dim obj_nodecontrol = NodeControl.GetNodeControl(lb.CommandArgument)
         ' The neighbour it passes, as Page_Load bound the list, takes this control's old order,
         ' and this control moves one beyond it.
-        Dim i As Integer = nodecontrols.FindIndex(Function(nc) nc.node_control_id = cph.node_control_id)
+        Dim i As Integer = nodecontrols.FindIndex(Function(nc) nc.node_control_id = obj_nodecontrol.node_control_id)
         Dim other As NodeControl = nodecontrols(If(lb.CommandName = "sortup", i - 1, i + 1))
-        other.sort_order = cph.sort_order
+        other.sort_order = obj_nodecontrol.sort_order
         other.Update()
         If lb.CommandName = "sortup" Then
-            cph.sort_order = cph.sort_order - 1
+            obj_nodecontrol.sort_order = obj_nodecontrol.sort_order - 1
         Else
-            cph.sort_order = cph.sort_order + 1
+            obj_nodecontrol.sort_order = obj_nodecontrol.sort_order + 1
         End If
-        cph.Update()
+        obj_nodecontrol.Update()
 
         BindControl()
     End Sub
@@ -260,9 +260,9 @@ Partial Public Class Site_ContentPlaceHolderManagerItem
 
     Protected Sub dwiz_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim wiz = DirectCast(sender, CommitWizard)
-        Dim nc = CInt(wiz.CommandArgument)
+        Dim ncid = CInt(wiz.CommandArgument)
 
-        NodeControl.DeleteNodeControl(nc)
+        NodeControl.DeleteNodeControl(ncid)
 
         BindControl()
     End Sub

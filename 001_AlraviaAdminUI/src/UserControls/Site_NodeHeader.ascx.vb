@@ -178,10 +178,10 @@ Namespace UserControls
             If Page.IsValid Then
                 Dim lht As Controls.LabelHiddenTextbox = DirectCast(sender, Controls.LabelHiddenTextbox)
                 Dim cn As BLL.Node = Groove.admin_current_node
-                Dim field_value As String = lht.CommandArgument
-                If field_value = "menu_item_text" Then
+                Dim field_name As String = lht.CommandArgument
+                If field_name = "menu_item_text" Then
                     cn.menu_item_text = lht.Text
-                ElseIf field_value = "page_link_text" Then
+                ElseIf field_name = "page_link_text" Then
                     ' Empty link text falls back to the menu text, which then makes BindControl
                     ' show the "same as menu item text" note.
                     If String.IsNullOrEmpty(lht.Text) Then
@@ -189,7 +189,7 @@ Namespace UserControls
                     Else
                         cn.page_link_text = lht.Text
                     End If
-                ElseIf field_value = "short_description" Then
+                ElseIf field_name = "short_description" Then
                     cn.short_description = lht.Text
                 Else
                     Groove.RefreshPage()

@@ -583,8 +583,8 @@ Partial Public Class Site_PageSettings
     Protected Sub lb_delete_tag_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim lb As LinkButton = sender
         ' CommandArgument holds the tag_id set in rpt_tags_ItemDataBound.
-        Dim tagged_entity_id As Integer = lb.CommandArgument
-        Tag.DeleteEntityTag(admin_current_node.entity_key, tagged_entity_id)
+        Dim tag_id As Integer = lb.CommandArgument
+        Tag.DeleteEntityTag(admin_current_node.entity_key, tag_id)
         BindControl()
     End Sub
 #End Region

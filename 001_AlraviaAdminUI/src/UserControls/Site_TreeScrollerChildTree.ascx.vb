@@ -37,27 +37,27 @@ Public Class Site_TreeScrollerChildTree : Inherits AdminNavControlBase
 
         If node IsNot Nothing Then
             Dim spn_icon As HtmlControls.HtmlGenericControl = e.Item.FindControl("spn_icon")
-            Dim nodiplay As String = String.Empty
+            Dim nodisplay As String = String.Empty
             ' Hidden pages get an extra class, e.g. "folderNode nodisplay".
-            If node.display = False Then nodiplay = " nodisplay"
+            If node.display = False Then nodisplay = " nodisplay"
 
             ' Types outside WebPage to LocalFile leave the icon unset.
             Select Case node.node_type_id
                 Case BLL.NodeType.WebPage
                     spn_icon.InnerHtml = "Webpage"
-                    spn_icon.Attributes.Add("class", String.Format("webpageNode{0}", nodiplay))
+                    spn_icon.Attributes.Add("class", String.Format("webpageNode{0}", nodisplay))
 
                 Case BLL.NodeType.Folder
                     spn_icon.InnerHtml = "Folder"
-                    spn_icon.Attributes.Add("class", String.Format("folderNode{0}", nodiplay))
+                    spn_icon.Attributes.Add("class", String.Format("folderNode{0}", nodisplay))
 
                 Case BLL.NodeType.ExternalUrl
                     spn_icon.InnerHtml = "External Url"
-                    spn_icon.Attributes.Add("class", String.Format("externalUrlNode{0}", nodiplay))
+                    spn_icon.Attributes.Add("class", String.Format("externalUrlNode{0}", nodisplay))
 
                 Case BLL.NodeType.LocalFile
                     spn_icon.InnerHtml = "Local File"
-                    spn_icon.Attributes.Add("class", String.Format("localFileNode{0}", nodiplay))
+                    spn_icon.Attributes.Add("class", String.Format("localFileNode{0}", nodisplay))
 
             End Select
 
