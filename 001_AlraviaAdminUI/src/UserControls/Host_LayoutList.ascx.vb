@@ -12,8 +12,7 @@ Public Class Host_LayoutList
         ' Reset on every load, then shown again only when binding produced zero rows.
         lit_noitems.Visible = False
 
-        Dim layouts As List(Of Node) = Groove.admin_root.layouts
-        rpt.DataSource = layouts
+        rpt.DataSource = Groove.admin_root.layouts
         rpt.DataBind()
 
         If rpt.Items.Count = 0 Then

@@ -109,7 +109,7 @@ Partial Public Class Host_themes
     Protected Sub lb_delete_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lb_delete.Click
         Dim lb As LinkButton = sender
         Dim theme_id As Integer = lb.CommandArgument
-        Dim success As Boolean = BLL.Theme.DeleteTheme(theme_id)
+        BLL.Theme.DeleteTheme(theme_id)
         Response.Redirect(Request.Url.AbsoluteUri)
     End Sub
 

@@ -136,7 +136,6 @@ Partial Public Class Site_ContentPlaceHolderManager
     End Sub
 
     Protected Sub lb_add_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lb_add.Click
-        Dim node_id As Integer
         ' This local hides the publish_id field; 0 means the control is inserted directly.
         Dim publish_id As Integer
         If Page.IsValid Then
@@ -144,7 +143,7 @@ Partial Public Class Site_ContentPlaceHolderManager
             If obj_node.managed_on_publish Then _
                 publish_id = Groove.publish_admin_working.publish_id
 
-            node_id = NodeControl.InsertNodeControl(obj_node.node_id, ddl_control.SelectedValue, txt_name.Text, ddl_cph.SelectedValue, 0, publish_id, True)
+            NodeControl.InsertNodeControl(obj_node.node_id, ddl_control.SelectedValue, txt_name.Text, ddl_cph.SelectedValue, 0, publish_id, True)
         End If
         Groove.RefreshPage()
     End Sub

@@ -141,12 +141,10 @@ Partial Public Class Site_ContentPlaceHolderManagerItem
             tagname = tagname.ToLower
 
             '   add registration
-            Dim regtag As String = Server.HtmlEncode(String.Format("<%@ register tagprefix=""mfb"" tagname=""{0}"" src=""{1}"" %>", tagname, obj_nodecontrol.control.ascx_source))
-            lbl_register.Text = regtag
+            lbl_register.Text = Server.HtmlEncode(String.Format("<%@ register tagprefix=""mfb"" tagname=""{0}"" src=""{1}"" %>", tagname, obj_nodecontrol.control.ascx_source))
 
             '   add call out tag
-            Dim subtag As String = Server.HtmlEncode(String.Format("<mfb:{0} runat=""server"" node_control_id=""{1}"" />", tagname, obj_nodecontrol.node_control_id))
-            lbl_callout.Text = subtag
+            lbl_callout.Text = Server.HtmlEncode(String.Format("<mfb:{0} runat=""server"" node_control_id=""{1}"" />", tagname, obj_nodecontrol.node_control_id))
 
             '--------------------------------------------------------------------------------------------
 

@@ -220,7 +220,7 @@ Namespace UserControls
             ' Built before deleting, while the current node can still be read. For example, with
             ' path_admin_site "/admin/" and parent 12 this gives "/admin/Designer.aspx?node=12".
             Dim retview As String = String.Format("{0}Designer.aspx?node={1}", Groove.path_admin_site, parent_id)
-            Dim purge As Boolean = Node.DeleteNode(Groove.admin_current_node.node_id)
+            Node.DeleteNode(Groove.admin_current_node.node_id)
             ' Redirects away because the node this control shows has just been deleted.
             Response.Redirect(retview)
         End Sub

@@ -23,9 +23,7 @@ Public Class Site_TreeScrollerChildTree : Inherits AdminNavControlBase
             ' Top-level nodes use ManualNodesInsertedLast. Others use their parent's child sort setting.
             If ref_node.parent_id = 0 Then sort_type = BLL.ChildSortType.ManualNodesInsertedLast Else sort_type = ref_node.parent_node.child_sort_type_id
 
-            Dim nodes = BLL.Node.GetChildNodes(Groove.admin_root.root_id, ref_node.parent_id, sort_type)
-
-            rpt.DataSource = nodes
+            rpt.DataSource = BLL.Node.GetChildNodes(Groove.admin_root.root_id, ref_node.parent_id, sort_type)
             rpt.DataBind()
         Else
             Me.Visible = False
