@@ -107,11 +107,11 @@ Namespace UserControls
                 txt_external_url.Text = cn.external_url
                 ddl_link_target.SelectedValue = cn.external_target
             End If
-            If cn.node_type_id = 4 Then
+            If cn.node_type_id = NodeType.LocalFile Then
                 fld_external.Visible = True
                 lbl_txt_external_url.Text = "Enter the virtual path for the local file"
                 lbl_external_example.Text = "example: /Documents/Site/Contact.pdf"
-            ElseIf cn.node_type_id = 3 Then
+            ElseIf cn.node_type_id = NodeType.ExternalUrl Then
                 fld_external.Visible = True
                 lbl_txt_external_url.Text = "Enter the external url"
                 lbl_external_example.Text = "example: www.sample-company.example"
@@ -178,10 +178,10 @@ Namespace UserControls
             If Page.IsValid Then
                 Dim lht As Controls.LabelHiddenTextbox = DirectCast(sender, Controls.LabelHiddenTextbox)
                 Dim cn As BLL.Node = Groove.admin_current_node
-                Dim field_value As String = lht.CommandArgument
-                If field_value = "menu_item_text" Then
+                Dim field_name As String = lht.CommandArgument
+                If field_name = "menu_item_text" Then
                     cn.menu_item_text = lht.Text
-                ElseIf field_value = "page_link_text" Then
+                ElseIf field_name = "page_link_text" Then
                     ' Empty link text falls back to the menu text, which then makes BindControl
                     ' show the "same as menu item text" note.
                     If String.IsNullOrEmpty(lht.Text) Then
@@ -189,7 +189,7 @@ Namespace UserControls
                     Else
                         cn.page_link_text = lht.Text
                     End If
-                ElseIf field_value = "short_description" Then
+                ElseIf field_name = "short_description" Then
                     cn.short_description = lht.Text
                 Else
                     Groove.RefreshPage()
@@ -220,7 +220,7 @@ Namespace UserControls
             ' Built before deleting, while the current node can still be read. For example, with
             ' path_admin_site "/admin/" and parent 12 this gives "/admin/Designer.aspx?node=12".
             Dim retview As String = String.Format("{0}Designer.aspx?node={1}", Groove.path_admin_site, parent_id)
-            Dim purge As Boolean = Node.DeleteNode(Groove.admin_current_node.node_id)
+            Node.DeleteNode(Groove.admin_current_node.node_id)
             ' Redirects away because the node this control shows has just been deleted.
             Response.Redirect(retview)
         End Sub

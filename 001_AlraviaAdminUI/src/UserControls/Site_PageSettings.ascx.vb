@@ -276,10 +276,10 @@ Partial Public Class Site_PageSettings
 
         '++++++++++++++++++++++++++++++++
         '+++ Hide things From Groups +++
-        If n.node_type_id <> 1 Then
+        If n.node_type_id <> NodeType.WebPage Then
             chk_managed_on_publish.Visible = False
             div_meta.Visible = False
-            If Not (n.node_type_id = 4 Or n.node_type_id = 3) Then
+            If Not (n.node_type_id = NodeType.LocalFile Or n.node_type_id = NodeType.ExternalUrl) Then
                 'hide anchors
                 div_anchor.Visible = False
             End If
@@ -583,8 +583,8 @@ Partial Public Class Site_PageSettings
     Protected Sub lb_delete_tag_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim lb As LinkButton = sender
         ' CommandArgument holds the tag_id set in rpt_tags_ItemDataBound.
-        Dim tagged_entity_id As Integer = lb.CommandArgument
-        Tag.DeleteEntityTag(admin_current_node.entity_key, tagged_entity_id)
+        Dim tag_id As Integer = lb.CommandArgument
+        Tag.DeleteEntityTag(admin_current_node.entity_key, tag_id)
         BindControl()
     End Sub
 #End Region
