@@ -500,7 +500,7 @@ Public Class ProviderTests
             Dim comment As CommentDetails = comments.GetComment(id)
             Assert.Equal("Hello", comment.body)
             Assert.NotEqual(Guid.Empty, comment.comment_key)
-            Assert.Equal(id, comments.GetCommentByCommentyKey(comment.comment_key).comment_id)
+            Assert.Equal(id, comments.GetCommentByCommentKey(comment.comment_key).comment_id)
             Assert.Equal(id, Assert.Single(comments.GetComments(key)).comment_id)
             Assert.Equal(id, Assert.Single(comments.GetCommentsNotApproved(root_id)).comment_id)
             Assert.Equal(id, Assert.Single(comments.GetComments(root_id, 5)).comment_id)
@@ -541,7 +541,7 @@ Public Class ProviderTests
             Dim task_id As Integer = publishes.InsertPublishTask(New PublishTaskDetails(0, id, "setmasterpage", "1,2", T, T, "test"))
             Dim second_id As Integer = publishes.InsertPublishTask(New PublishTaskDetails(0, id, "setnodetoarchived", "3", T, T, "test"))
             Assert.Equal({task_id, second_id}, publishes.GetPublishTasks(id).Select(Function(t) t.publish_task_id))
-            Assert.Equal(second_id, Assert.Single(publishes.GetPublicTasksByTaskName(id, "setnodetoarchived")).publish_task_id)
+            Assert.Equal(second_id, Assert.Single(publishes.GetPublishTasksByTaskName(id, "setnodetoarchived")).publish_task_id)
             Dim task As PublishTaskDetails = publishes.GetPublishTask(task_id)
             task.parameter_list = "4"
             task.task = "setmasterpage" & New String("x"c, 60)

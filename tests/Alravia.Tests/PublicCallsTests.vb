@@ -263,7 +263,7 @@ Public Class PublicCallsTests
         Publish.ProcessPending(root_id)
         Assert.Equal(55, Node.GetNode(archived.node_id).master_template_id)
         Assert.Equal("node_id=" & archived.node_id & ",master_template_id=55",
-            PublishTask.GetPublicTasksByTaskName(Publish.GetWorkingPublish(root_id).publish_id, "setmasterpage").Single().parameter_list)
+            PublishTask.GetPublishTasksByTaskName(Publish.GetWorkingPublish(root_id).publish_id, "setmasterpage").Single().parameter_list)
     End Sub
 
     ''' <summary>

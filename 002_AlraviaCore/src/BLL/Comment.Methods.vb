@@ -119,7 +119,7 @@ Namespace BLL
                 result = CType(BizObject.Cache(cacheKey), Comment)
             Else
                 ' Get the item from the DAL
-                result = GetCommentFromCommentDetails(CoreProvider.Comment().GetCommentByCommentyKey(comment_key))
+                result = GetCommentFromCommentDetails(CoreProvider.Comment().GetCommentByCommentKey(comment_key))
                 ' Cache the item
                 CacheData(cacheKey, result)
             End If

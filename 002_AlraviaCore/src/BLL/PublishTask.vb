@@ -95,7 +95,7 @@ Namespace BLL
             Return rv
         End Function
  
-        Public Shared Function GetPublicTasksByTaskName(ByVal publish_id As Integer, ByVal task As String) As List(Of PublishTask)
+        Public Shared Function GetPublishTasksByTaskName(ByVal publish_id As Integer, ByVal task As String) As List(Of PublishTask)
             Dim rv As List(Of PublishTask)
             ' The task name is part of the key; for example, publication 3 and "setnodetoarchived"
             ' give "publishtask_publishtasks_getpublictaskbytaskname_3_setnodetoarchived".
@@ -106,7 +106,7 @@ Namespace BLL
                 rv = CType(BizObject.Cache(cacheKey), List(Of PublishTask))
             Else
                 'Retrieve the item from the data store
-                rv = GetPublishTaskCollectionFromPublishTaskDetailsList(CoreProvider.Publish.GetPublicTasksByTaskName(publish_id, task))
+                rv = GetPublishTaskCollectionFromPublishTaskDetailsList(CoreProvider.Publish.GetPublishTasksByTaskName(publish_id, task))
                 'add the item to the cache
                 CacheData(cacheKey, rv)
             End If

@@ -78,7 +78,7 @@ Namespace DAL
 
         'Abstract Methods: derived classes must override these methods 
         Public MustOverride Function GetComment(ByVal comment_id As Integer) As CommentDetails
-        Public MustOverride Function GetCommentByCommentyKey(ByVal comment_key As Guid) As CommentDetails
+        Public MustOverride Function GetCommentByCommentKey(ByVal comment_key As Guid) As CommentDetails
         Public MustOverride Function GetComments(ByVal entity_key As Guid) As List(Of CommentDetails)
         Public MustOverride Function GetComments(ByVal root_id As Integer, ByVal max_count As Integer) As List(Of CommentDetails)
         Public MustOverride Function GetCommentsByDateRange(ByVal root_id As Integer, ByVal start_date As Date, ByVal end_date As Date) As List(Of CommentDetails)

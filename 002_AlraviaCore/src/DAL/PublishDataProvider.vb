@@ -125,7 +125,7 @@ Namespace DAL
         ' publishtask methods
         Public MustOverride Function GetPublishTask(ByVal publish_task_id As Integer) As PublishTaskDetails
         Public MustOverride Function GetPublishTasks(ByVal publish_id As Integer) As List(Of PublishTaskDetails)
-        Public MustOverride Function GetPublicTasksByTaskName(ByVal publish_id As Integer, ByVal task As String) As List(Of PublishTaskDetails)
+        Public MustOverride Function GetPublishTasksByTaskName(ByVal publish_id As Integer, ByVal task As String) As List(Of PublishTaskDetails)
         Public MustOverride Function InsertPublishTask(ByVal record As PublishTaskDetails) As Integer
         Public MustOverride Function UpdatePublishTask(ByVal record As PublishTaskDetails) As Boolean
         Public MustOverride Function DeletePublishTask(ByVal publish_task_id As Integer) As Boolean

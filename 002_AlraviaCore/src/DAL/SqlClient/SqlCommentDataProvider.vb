@@ -36,7 +36,7 @@ Namespace DAL.SqlClient
             End Using
         End Function
 
-        Public Overrides Function GetCommentByCommentyKey(ByVal comment_key As Guid) As CommentDetails
+        Public Overrides Function GetCommentByCommentKey(ByVal comment_key As Guid) As CommentDetails
             Using connection As New SqlConnection(ConnectionString)
                 Dim command As SqlCommand = new SqlCommand("alravia_core_comment_GetCommentByCommentyKey_sp", connection)
                 command.CommandType = CommandType.StoredProcedure

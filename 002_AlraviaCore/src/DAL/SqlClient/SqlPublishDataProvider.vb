@@ -268,7 +268,7 @@ Namespace DAL.SqlClient
         ''' <summary>
         ''' Filters the tasks of one publish by task name, which is sent as up to 100 characters.
         ''' </summary>
-        Public Overrides Function GetPublicTasksByTaskName(ByVal publish_id As Integer, ByVal task As String) As List(Of PublishTaskDetails)
+        Public Overrides Function GetPublishTasksByTaskName(ByVal publish_id As Integer, ByVal task As String) As List(Of PublishTaskDetails)
 
             Using connection As New SqlConnection(ConnectionString)
 
