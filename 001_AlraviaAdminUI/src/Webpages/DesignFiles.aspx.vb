@@ -136,7 +136,6 @@ Partial Public Class DesignFiles
 
             Dim master_virtual_path As String = String.Empty
             Dim [alias] As String = String.Empty
-            Dim master_template_id As Integer
 
             Dim item As RepeaterItem = Me.rpt_files.Items(ii)
             ' Assumes the folder value has leading and trailing slashes, e.g. "/masters/" and
@@ -145,7 +144,7 @@ Partial Public Class DesignFiles
             [alias] = CType(item.FindControl("txt_alias"), TextBox).Text
             item = Nothing
 
-            master_template_id = MasterTemplate.InsertMasterTemplate([alias], master_virtual_path, admin_root.root_id)
+            MasterTemplate.InsertMasterTemplate([alias], master_virtual_path, admin_root.root_id)
         End If
 
         ' Runs even when validation failed.
@@ -171,7 +170,7 @@ Partial Public Class DesignFiles
     Protected Sub dwiz_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim dwiz As CommitWizard = CType(sender, CommitWizard)
         Dim ii As Integer = CType(dwiz.CommandArgument, Integer)
-        Dim b As Boolean = MasterTemplate.DeleteMasterTemplate(ii)
+        MasterTemplate.DeleteMasterTemplate(ii)
         ' Reloading the page rebinds both lists without the deleted template, and the folder list
         ' starts again at its first entry.
         Response.Redirect(Request.Url.AbsoluteUri)

@@ -134,7 +134,6 @@ Partial Class MasterPages
             ' same order on this postback for the index to pick the clicked file's name and alias.
             Dim LinkButtonCommandArgument As Integer = CInt(CType(sender, LinkButton).CommandArgument)
             Dim strpath As String = String.Empty
-            Dim intMasterTemplateId As Integer
             Dim name As String = String.Empty
 
             With rpt_files.Items(LinkButtonCommandArgument)
@@ -142,7 +141,7 @@ Partial Class MasterPages
                 name = CType(.FindControl("txt_alias"), TextBox).Text
             End With
 
-            intMasterTemplateId = Core.BLL.MasterTemplate.InsertMasterTemplate(name, strpath, Groove.admin_root.root_id)
+            Core.BLL.MasterTemplate.InsertMasterTemplate(name, strpath, Groove.admin_root.root_id)
         End If
 
         Groove.RefreshPage()
@@ -289,7 +288,7 @@ Partial Class MasterPages
     Protected Sub dwiz_Click(sender As Object, e As EventArgs)
         Dim cwiz As Controls.CommitWizard = CType(sender, CommitWizard)
         Dim mter_id As Integer = CInt(cwiz.CommandArgument)
-        Dim success As Boolean = Core.BLL.MasterTemplate.DeleteMasterTemplate(mter_id)
+        Core.BLL.MasterTemplate.DeleteMasterTemplate(mter_id)
         ' Redirecting to the same URL rebuilds both lists from the current data.
         Response.Redirect(Request.Url.AbsoluteUri)
     End Sub

@@ -39,7 +39,7 @@ Partial Class PingServices
     End Sub
     Protected Sub lb_add_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lb_add.Click
         If Page.IsValid Then
-            Dim result As Integer = BLL.PingService.InsertPingService(txt_name.Text)
+            BLL.PingService.InsertPingService(txt_name.Text)
             txt_name.Text = String.Empty
             BindPage()
         End If

@@ -15,10 +15,8 @@ Partial Public Class Themes
             lit_success.Visible = False
 
             Dim directories() As String = Directory.GetDirectories(Server.MapPath("~/App_Themes/"))
-            Dim dirstr As String = String.Empty
             For Each str As String In directories
-                dirstr = str
-                Dim dirinf As New DirectoryInfo(dirstr)
+                Dim dirinf As New DirectoryInfo(str)
                 If ((dirinf.Attributes And FileAttributes.Hidden) <> FileAttributes.Hidden) Then
                     ' The item text is the folder path with the mapped App_Themes prefix stripped,
                     ' e.g. "...\App_Themes\Blue" becomes "Blue". That text must equal the
@@ -153,7 +151,7 @@ Partial Public Class Themes
         Dim lb As LinkButton = DirectCast(sender, LinkButton)
         Dim theme_id As Integer = CInt(lb.CommandArgument)
 
-        Dim success As Boolean = BLL.Theme.DeleteTheme(theme_id)
+        BLL.Theme.DeleteTheme(theme_id)
         Groove.RefreshPage()
     End Sub
 
@@ -238,7 +236,7 @@ Partial Public Class Themes
             Dim css_path As String = lht.CommandArgument
             ' Edits apply to whichever theme is selected in ddl_theme_config.
             Dim current_theme As Theme = BLL.Theme.GetTheme(CInt(ddl_theme_config.SelectedValue))
-            Dim success As Boolean = current_theme.manifest.UpdateStyleSheetMedia(css_path, lht.Text)
+            current_theme.manifest.UpdateStyleSheetMedia(css_path, lht.Text)
             BindControl()
         End If
     End Sub
@@ -248,7 +246,7 @@ Partial Public Class Themes
         If Not lhddl Is Nothing Then
             Dim css_path As String = lhddl.CommandArgument
             Dim current_theme As Theme = BLL.Theme.GetTheme(CInt(ddl_theme_config.SelectedValue))
-            Dim success As Boolean = current_theme.manifest.SetStyleSheetGroup(css_path, lhddl.dropdownlist.SelectedValue)
+            current_theme.manifest.SetStyleSheetGroup(css_path, lhddl.dropdownlist.SelectedValue)
             BindControl()
         End If
     End Sub

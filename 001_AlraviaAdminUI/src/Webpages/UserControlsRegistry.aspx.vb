@@ -137,7 +137,6 @@ Namespace Webpages
 
                 If rc.use_count > 0 Then
                     Dim nc As NodeControl = Nothing
-                    Dim arr As New ArrayList
                     For Each nc In rc.node_controls
                         ' A shared control used by any node of another root keeps its unshare
                         ' button hidden, so other sites do not lose a control they use.

@@ -116,7 +116,7 @@ Public Class LayoutEditor
             If root_is_layout Then
 
                 Dim root_default_node_id As Integer = Core.BLL.Node.InsertNode(0, admin_root.root_id, 1, component_id, CInt(ddl_mastertemplate.SelectedValue), root_layout_node_id, child_component_id, CInt(ddl_child_sort.SelectedValue), theme_id, "Home", Nothing, "Home", Nothing, Nothing, Nothing, Nothing, "Home", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Date.Today, Nothing, Nothing, Nothing, True, True, True, False, False, False, String.Empty, 0.5, "m")
-                Dim publish_id As Integer = Core.BLL.Publish.InsertPublish(admin_root.root_id, Date.Now, "c", "")
+                Core.BLL.Publish.InsertPublish(admin_root.root_id, Date.Now, "c", "")
                 With admin_root
                     .child_layout_node_id = root_layout_node_id
                     .default_node_id = root_default_node_id
