@@ -285,8 +285,8 @@ Partial Public Class TagsGroups
                     Case "savegroup"
                         ' The posted textbox values must be read before BindPage runs, because
                         ' rebinding fills these textboxes again from the stored group.
-                        nameclipper = CStr(CType(itm.FindControl("txt_group_name"), TextBox).Text)
-                        descclipper = CStr(CType(itm.FindControl("txt_group_description"), TextBox).Text)
+                        nameclipper = CType(itm.FindControl("txt_group_name"), TextBox).Text
+                        descclipper = CType(itm.FindControl("txt_group_description"), TextBox).Text
                         Group.UpdateGroup(savenew_group_id, Groove.admin_root.root_id, nameclipper, descclipper)
                 End Select
             End If

@@ -172,7 +172,7 @@ Namespace Webpages
         Protected Sub dwiz_Click(ByVal sender As Object, ByVal e As EventArgs)
             Dim dwiz As CommitWizard = DirectCast(sender, CommitWizard)
             Dim retval As Integer = CInt(dwiz.CommandArgument)
-            RegisteredControl.DeleteControl(CInt(retval))
+            RegisteredControl.DeleteControl(retval)
             ddl_ascx_editor.Items.Clear()
             If ddl_dir.SelectedValue = ddl_dir_editor.SelectedValue Then ddl_ascx.Items.Clear()
             BindPage()
