@@ -115,16 +115,16 @@ Namespace Webpages
                     cssClassAddition = " nodisplay"
                 End If
                 Select Case nv.node_type_id
-                    Case 1
+                    Case NodeType.WebPage
                         spn_icon.InnerHtml = "Webpage"
                         spn_icon.Attributes.Add("class", String.Format("webpageNode{0}", cssClassAddition))
-                    Case 2
+                    Case NodeType.Folder
                         spn_icon.InnerHtml = "Folder"
                         spn_icon.Attributes.Add("class", String.Format("folderNode{0}", cssClassAddition))
-                    Case 3
+                    Case NodeType.ExternalUrl
                         spn_icon.InnerHtml = "External Url"
                         spn_icon.Attributes.Add("class", String.Format("externalUrlNode{0}", cssClassAddition))
-                    Case 4
+                    Case NodeType.LocalFile
                         spn_icon.InnerHtml = "Local File"
                         spn_icon.Attributes.Add("class", String.Format("localFileNode{0}", cssClassAddition))
                 End Select

@@ -23,7 +23,7 @@ Public Class LayoutEditor
             ddl_child_sort.DataTextField = "name"
             ddl_child_sort.DataValueField = "child_sort_type_id"
             ddl_child_sort.DataBind()
-            ddl_child_sort.SelectedValue = CStr(8)
+            ddl_child_sort.SelectedValue = CStr(Core.BLL.ChildSortType.ManualNodesInsertedLast)
             Dim components As List(Of Core.BLL.Component) = Core.BLL.Component.GetComponentsManageNode(admin_root.root_id)
             ' With one component or none, the component lists stay unbound and their labels
             ' hidden. On save, label visibility decides whether the selections are applied.
@@ -112,10 +112,10 @@ Public Class LayoutEditor
             ' For a site's first layout, this also creates a "Home" page, inserts a publish record
             ' and points the root's child layout and default node at the new nodes.
             Dim root_is_layout As Boolean = (admin_root.HasNodeCreationRequirements And Not admin_root.HasLayoutNodes)
-            Dim root_layout_node_id As Integer = Core.BLL.Node.InsertNode(0, admin_root.root_id, 1, component_id, CInt(ddl_mastertemplate.SelectedValue), 0, child_component_id, CInt(ddl_child_sort.SelectedValue), theme_id, txt_name.Text, Nothing, txt_name.Text, Nothing, Nothing, Nothing, Nothing, String.Format("Layout: {0}", txt_name.Text), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Date.MinValue, Nothing, Nothing, Nothing, False, True, True, False, True, False, Nothing, 0.5, "m")
+            Dim root_layout_node_id As Integer = Core.BLL.Node.InsertNode(0, admin_root.root_id, Core.BLL.NodeType.WebPage, component_id, CInt(ddl_mastertemplate.SelectedValue), 0, child_component_id, CInt(ddl_child_sort.SelectedValue), theme_id, txt_name.Text, Nothing, txt_name.Text, Nothing, Nothing, Nothing, Nothing, String.Format("Layout: {0}", txt_name.Text), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Date.MinValue, Nothing, Nothing, Nothing, False, True, True, False, True, False, Nothing, 0.5, "m")
             If root_is_layout Then
 
-                Dim root_default_node_id As Integer = Core.BLL.Node.InsertNode(0, admin_root.root_id, 1, component_id, CInt(ddl_mastertemplate.SelectedValue), root_layout_node_id, child_component_id, CInt(ddl_child_sort.SelectedValue), theme_id, "Home", Nothing, "Home", Nothing, Nothing, Nothing, Nothing, "Home", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Date.Today, Nothing, Nothing, Nothing, True, True, True, False, False, False, String.Empty, 0.5, "m")
+                Dim root_default_node_id As Integer = Core.BLL.Node.InsertNode(0, admin_root.root_id, Core.BLL.NodeType.WebPage, component_id, CInt(ddl_mastertemplate.SelectedValue), root_layout_node_id, child_component_id, CInt(ddl_child_sort.SelectedValue), theme_id, "Home", Nothing, "Home", Nothing, Nothing, Nothing, Nothing, "Home", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Date.Today, Nothing, Nothing, Nothing, True, True, True, False, False, False, String.Empty, 0.5, "m")
                 Core.BLL.Publish.InsertPublish(admin_root.root_id, Date.Now, "c", "")
                 With admin_root
                     .child_layout_node_id = root_layout_node_id
