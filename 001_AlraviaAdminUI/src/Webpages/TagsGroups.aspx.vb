@@ -30,11 +30,11 @@ Partial Public Class TagsGroups
         ' Bundle id 0 stands for tags that are in no bundle. rpt_bundles_ItemDataBound lists
         ' bundable tags for it and hides its delete control.
         bundles.Add(New TagBundle(0, Groove.admin_root.root_id, "Unbundled tags", DateTime.MinValue, DateTime.MinValue, Nothing))
-        Dim bandle_result As List(Of TagBundle) = TagBundle.GetTagBundles(Groove.admin_root.root_id)
+        Dim bundle_result As List(Of TagBundle) = TagBundle.GetTagBundles(Groove.admin_root.root_id)
         ' Moving is enabled only when at least one real bundle exists, since otherwise the only
         ' destination would be unbundled.
-        enable_mover = bandle_result.Count > 0
-        bundles.AddRange(bandle_result)
+        enable_mover = bundle_result.Count > 0
+        bundles.AddRange(bundle_result)
 
         rpt_bundles.DataSource = bundles
         rpt_bundles.DataBind()
@@ -44,7 +44,7 @@ Partial Public Class TagsGroups
 
         If enable_mover And rpt_movers.Items.Count > 0 Then
             pnl_movers.Visible = True
-            ddl_movebundle.DataSource = bandle_result
+            ddl_movebundle.DataSource = bundle_result
             ddl_movebundle.DataTextField = "name"
             ddl_movebundle.DataValueField = "bundle_id"
             ddl_movebundle.DataBind()
@@ -118,13 +118,13 @@ Partial Public Class TagsGroups
             Select Case True
                 ' Tags are sized in bands of one standard deviation. With sd = 5, a count up to 5
                 ' is smallest, 6–10 small, 11–15 big, 16–20 bigger and over 20 biggest.
-                Case t.count <= tag_standeviation * 2 And t.count > tag_standeviation
+                Case t.count <= tag_standard_deviation * 2 And t.count > tag_standard_deviation
                     lb.CssClass = "small"
-                Case t.count <= tag_standeviation * 3 And t.count > tag_standeviation * 2
+                Case t.count <= tag_standard_deviation * 3 And t.count > tag_standard_deviation * 2
                     lb.CssClass = "big"
-                Case t.count <= tag_standeviation * 4 And t.count > tag_standeviation * 3
+                Case t.count <= tag_standard_deviation * 4 And t.count > tag_standard_deviation * 3
                     lb.CssClass = "bigger"
-                Case t.count > tag_standeviation * 4
+                Case t.count > tag_standard_deviation * 4
                     lb.CssClass = "biggest"
                 Case Else
                     lb.CssClass = "smallest"
@@ -158,7 +158,7 @@ Partial Public Class TagsGroups
         End If
     End Sub
 
-    Protected Sub ddl_movebundle_SelectedIndexChanges(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddl_movebundle.SelectedIndexChanged
+    Protected Sub ddl_movebundle_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddl_movebundle.SelectedIndexChanged
         Dim t As Tag = Nothing
         Dim lst As List(Of Tag) = GetTagMovers()
         Dim selectedbundleid As Integer = ddl_movebundle.SelectedValue
@@ -311,7 +311,7 @@ Partial Public Class TagsGroups
         End Get
     End Property
 
-    Private ReadOnly Property tag_standeviation() As Double
+    Private ReadOnly Property tag_standard_deviation() As Double
         Get
 
             Dim sumOfSquaredError As Double = 0

@@ -15,9 +15,9 @@ Namespace Webpages
                 chk_has_editor.Checked = False
                 pnl_editor.Visible = False
 
-                Dim allDirectiories() As String = Groove.GetFullDirectoryTree(Server.MapPath(CoreSettings.GetSetting("SITE_ControlsDirectory")))
+                Dim allDirectories() As String = Groove.GetFullDirectoryTree(Server.MapPath(CoreSettings.GetSetting("SITE_ControlsDirectory")))
                 Dim mydir As String = String.Empty
-                For Each mydir In allDirectiories
+                For Each mydir In allDirectories
                     Dim addval As String = Groove.RewriteServerPathAsVirtualPath(mydir, True)
                     ddl_dir.Items.Add(New ListItem(addval))
                     ddl_dir_editor.Items.Add(New ListItem(addval))
@@ -96,8 +96,8 @@ Namespace Webpages
                 ' The panel's visibility, driven by chk_has_editor, decides whether an editor
                 ' source is stored.
                 If pnl_editor.Visible Then
-                    Dim ascx_sourceEDITOR As String = String.Format("~{0}{1}", ddl_dir_editor.SelectedValue, ddl_ascx_editor.SelectedValue)
-                    RegisteredControl.InsertControl(0, Groove.admin_root.root_id, txt_name.Text, ascx_source, ascx_sourceEDITOR, True)
+                    Dim ascx_source_editor As String = String.Format("~{0}{1}", ddl_dir_editor.SelectedValue, ddl_ascx_editor.SelectedValue)
+                    RegisteredControl.InsertControl(0, Groove.admin_root.root_id, txt_name.Text, ascx_source, ascx_source_editor, True)
                 Else
                     RegisteredControl.InsertControl(0, Groove.admin_root.root_id, txt_name.Text, ascx_source, String.Empty, False)
                 End If
