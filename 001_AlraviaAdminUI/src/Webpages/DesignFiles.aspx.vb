@@ -132,12 +132,12 @@ Partial Public Class DesignFiles
     Protected Sub lb_add_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         If Page.IsValid Then
             Dim lb As LinkButton = CType(sender, LinkButton)
-            Dim ii As Integer = CType(lb.CommandArgument, Integer)
+            Dim item_index As Integer = CType(lb.CommandArgument, Integer)
 
             Dim master_virtual_path As String = String.Empty
             Dim [alias] As String = String.Empty
 
-            Dim item As RepeaterItem = Me.rpt_files.Items(ii)
+            Dim item As RepeaterItem = Me.rpt_files.Items(item_index)
             ' Assumes the folder value has leading and trailing slashes, e.g. "/masters/" and
             ' "a.master" give "~/masters/a.master".
             master_virtual_path = [String].Format("~{0}{1}", Me.ddl_dir.SelectedValue, CType(item.FindControl("lit_filename"), Literal).Text)
@@ -159,8 +159,8 @@ Partial Public Class DesignFiles
     Protected Sub lht_alias_Click(ByVal sender As Object, ByVal e As EventArgs)
         If Page.IsValid Then
             Dim lht As LabelHiddenTextbox = CType(sender, LabelHiddenTextbox)
-            Dim ii As Integer = CType(lht.CommandArgument, Integer)
-            Dim mt As MasterTemplate = MasterTemplate.GetMasterTemplate(ii)
+            Dim master_template_id As Integer = CType(lht.CommandArgument, Integer)
+            Dim mt As MasterTemplate = MasterTemplate.GetMasterTemplate(master_template_id)
             mt.name = lht.Text
             mt.Update()
             Me.BindPage()
@@ -169,8 +169,8 @@ Partial Public Class DesignFiles
 
     Protected Sub dwiz_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim dwiz As CommitWizard = CType(sender, CommitWizard)
-        Dim ii As Integer = CType(dwiz.CommandArgument, Integer)
-        MasterTemplate.DeleteMasterTemplate(ii)
+        Dim master_template_id As Integer = CType(dwiz.CommandArgument, Integer)
+        MasterTemplate.DeleteMasterTemplate(master_template_id)
         ' Reloading the page rebinds both lists without the deleted template, and the folder list
         ' starts again at its first entry.
         Response.Redirect(Request.Url.AbsoluteUri)

@@ -14,10 +14,10 @@ Namespace Webpages
         Protected WithEvents pagesettings As UserControls.Site_PageSettings
 
         ''' <summary>
-        ''' Despite its name, this runs on Load. It sends the editor to the admin home when there is
-        ''' no current node, or when that node belongs to a different root than the admin root.
+        ''' Runs on Load. It sends the editor to the admin home when there is no current node, or
+        ''' when that node belongs to a different root than the admin root.
         ''' </summary>
-        Protected Sub Page_Init(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        Protected Sub CheckCurrentNode(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
             If Groove.admin_current_node Is Nothing Then
                 Response.Redirect(String.Format("{0}", Groove.path_admin))
             Else

@@ -106,8 +106,8 @@ Partial Public Class FileManager
     End Function
 
     Private Function IsAllowedFileType(ByVal file_name As String) As Boolean
-        For Each str_F As String In allowed_file_types()
-            If file_name.ToLower().EndsWith(str_F.ToLower) Then Return True
+        For Each file_type As String In allowed_file_types()
+            If file_name.ToLower().EndsWith(file_type.ToLower) Then Return True
         Next
         Return False
     End Function
@@ -187,9 +187,9 @@ Partial Public Class FileManager
     Protected Sub lb_upload_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lb_upload.Click
         If Page.IsValid And up_file.HasFile Then
             Dim allowed As Boolean = False
-            Dim str_F As String = String.Empty
-            For Each str_F In allowed_file_types()
-                If up_file.FileName.ToLower().EndsWith(str_F.ToLower) Then
+            Dim file_type As String = String.Empty
+            For Each file_type In allowed_file_types()
+                If up_file.FileName.ToLower().EndsWith(file_type.ToLower) Then
                     allowed = True
                     Exit For
                 End If

@@ -132,11 +132,11 @@ Partial Class MasterPages
         If Page.IsValid() Then
             ' The index is the one stored per row during binding, so the rows must bind in the
             ' same order on this postback for the index to pick the clicked file's name and alias.
-            Dim LinkButtonCommandArgument As Integer = CInt(CType(sender, LinkButton).CommandArgument)
+            Dim item_index As Integer = CInt(CType(sender, LinkButton).CommandArgument)
             Dim strpath As String = String.Empty
             Dim name As String = String.Empty
 
-            With rpt_files.Items(LinkButtonCommandArgument)
+            With rpt_files.Items(item_index)
                 strpath = String.Format("~{0}{1}", ddl_dir.SelectedValue, CType(.FindControl("lit_filename"), Literal).Text)
                 name = CType(.FindControl("txt_alias"), TextBox).Text
             End With

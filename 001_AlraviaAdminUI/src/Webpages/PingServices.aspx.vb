@@ -22,18 +22,18 @@ Partial Class PingServices
     Protected Sub rpt_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.RepeaterItemEventArgs) Handles rpt.ItemDataBound
         ' DataItem is Nothing for header, footer and separator items, so only data rows are
         ' filled.
-        Dim ci As BLL.PingService = e.Item.DataItem
-        If Not ci Is Nothing Then
+        Dim ping_service As BLL.PingService = e.Item.DataItem
+        If Not ping_service Is Nothing Then
             Dim lht As LabelHiddenTextbox = e.Item.FindControl("lht")
-            lht.label = ci.uri
-            lht.Text = ci.uri
-            lht.CommandArgument = ci.ping_service_id
+            lht.label = ping_service.uri
+            lht.Text = ping_service.uri
+            lht.CommandArgument = ping_service.ping_service_id
             ' Each row gets its own validation group, so saving one row checks only that row's
             ' validators.
-            lht.ValidationGroup = "updatePingService" & ci.ping_service_id.ToString
+            lht.ValidationGroup = "updatePingService" & ping_service.ping_service_id.ToString
 
             Dim dwiz As CommitWizard = e.Item.FindControl("dwiz")
-            dwiz.CommandArgument = ci.ping_service_id
+            dwiz.CommandArgument = ping_service.ping_service_id
 
         End If
     End Sub
@@ -48,10 +48,10 @@ Partial Class PingServices
     Protected Sub lht_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim lht As LabelHiddenTextbox = sender
         If Page.IsValid And Not lht Is Nothing Then
-            Dim ci As BLL.PingService = BLL.PingService.GetPingService(lht.CommandArgument)
-            If Not ci Is Nothing Then
-                ci.uri = lht.Text
-                ci.Update()
+            Dim ping_service As BLL.PingService = BLL.PingService.GetPingService(lht.CommandArgument)
+            If Not ping_service Is Nothing Then
+                ping_service.uri = lht.Text
+                ping_service.Update()
                 BindPage()
             End If
         End If
@@ -59,11 +59,11 @@ Partial Class PingServices
     Protected Sub dwiz_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim dwiz As CommitWizard = sender
         If Not dwiz Is Nothing Then
-            Dim ci As BLL.PingService = BLL.PingService.GetPingService(dwiz.CommandArgument)
+            Dim ping_service As BLL.PingService = BLL.PingService.GetPingService(dwiz.CommandArgument)
             ' The record may already be gone, for example after another delete; then nothing
             ' changes.
-            If Not ci Is Nothing Then
-                ci.Delete()
+            If Not ping_service Is Nothing Then
+                ping_service.Delete()
                 BindPage()
             End If
         End If

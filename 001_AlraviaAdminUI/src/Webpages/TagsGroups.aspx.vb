@@ -277,17 +277,17 @@ Partial Public Class TagsGroups
                 ' The index in args(0) is the row's position when it was bound. It only finds the
                 ' right row if rpt_groups is rebuilt in the same order on postback.
                 Dim itm As RepeaterItem = rpt_groups.Items(args(0))
-                Dim nameclipper As String = Nothing
-                Dim descclipper As String = Nothing
+                Dim group_name As String = Nothing
+                Dim group_description As String = Nothing
 
-                Dim savenew_group_id As Integer = args(1)
+                Dim group_id As Integer = args(1)
                 Select Case lb.CommandName.ToLower
                     Case "savegroup"
                         ' The posted textbox values must be read before BindPage runs, because
                         ' rebinding fills these textboxes again from the stored group.
-                        nameclipper = CType(itm.FindControl("txt_group_name"), TextBox).Text
-                        descclipper = CType(itm.FindControl("txt_group_description"), TextBox).Text
-                        Group.UpdateGroup(savenew_group_id, Groove.admin_root.root_id, nameclipper, descclipper)
+                        group_name = CType(itm.FindControl("txt_group_name"), TextBox).Text
+                        group_description = CType(itm.FindControl("txt_group_description"), TextBox).Text
+                        Group.UpdateGroup(group_id, Groove.admin_root.root_id, group_name, group_description)
                 End Select
             End If
         End If

@@ -98,9 +98,9 @@ Partial Public Class UserControlEditor
               Me.ddl_ascx.SelectedValue.Substring(Me.ddl_ascx.SelectedValue.LastIndexOf("/") + 1) _
               .ToLower.Replace(".ascx", String.Empty).ToLower
             ' Encoded so the directive shows as text instead of being parsed as markup.
-            Dim register_dir As String = Me.Server.HtmlEncode(String.Format( _
+            Dim register_directive As String = Me.Server.HtmlEncode(String.Format( _
                 "<%@ register tagprefix=""mfb"" tagname=""{0}"" src=""{1}"" %>", tagname, Me.ddl_ascx.SelectedValue))
-            Me.lbl_register.Text = register_dir
+            Me.lbl_register.Text = register_directive
 
             Dim control_directive As String = Me.Server.HtmlEncode(String.Format( _
                 "<mfb:{0} runat=""server"" />", tagname))

@@ -171,8 +171,8 @@ Namespace Webpages
 
         Protected Sub dwiz_Click(ByVal sender As Object, ByVal e As EventArgs)
             Dim dwiz As CommitWizard = DirectCast(sender, CommitWizard)
-            Dim retval As Integer = CInt(dwiz.CommandArgument)
-            RegisteredControl.DeleteControl(retval)
+            Dim control_id As Integer = CInt(dwiz.CommandArgument)
+            RegisteredControl.DeleteControl(control_id)
             ddl_ascx_editor.Items.Clear()
             If ddl_dir.SelectedValue = ddl_dir_editor.SelectedValue Then ddl_ascx.Items.Clear()
             BindPage()
