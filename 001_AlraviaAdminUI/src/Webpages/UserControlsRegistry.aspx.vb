@@ -15,9 +15,9 @@ Namespace Webpages
                 chk_has_editor.Checked = False
                 pnl_editor.Visible = False
 
-                Dim allDirectiories() As String = Groove.GetFullDirectoryTree(Server.MapPath(CoreSettings.GetSetting("SITE_ControlsDirectory")))
+                Dim allDirectories() As String = Groove.GetFullDirectoryTree(Server.MapPath(CoreSettings.GetSetting("SITE_ControlsDirectory")))
                 Dim mydir As String = String.Empty
-                For Each mydir In allDirectiories
+                For Each mydir In allDirectories
                     Dim addval As String = Groove.RewriteServerPathAsVirtualPath(mydir, True)
                     ddl_dir.Items.Add(New ListItem(addval))
                     ddl_dir_editor.Items.Add(New ListItem(addval))
@@ -96,8 +96,8 @@ Namespace Webpages
                 ' The panel's visibility, driven by chk_has_editor, decides whether an editor
                 ' source is stored.
                 If pnl_editor.Visible Then
-                    Dim ascx_sourceEDITOR As String = String.Format("~{0}{1}", ddl_dir_editor.SelectedValue, ddl_ascx_editor.SelectedValue)
-                    RegisteredControl.InsertControl(0, Groove.admin_root.root_id, txt_name.Text, ascx_source, ascx_sourceEDITOR, True)
+                    Dim ascx_source_editor As String = String.Format("~{0}{1}", ddl_dir_editor.SelectedValue, ddl_ascx_editor.SelectedValue)
+                    RegisteredControl.InsertControl(0, Groove.admin_root.root_id, txt_name.Text, ascx_source, ascx_source_editor, True)
                 Else
                     RegisteredControl.InsertControl(0, Groove.admin_root.root_id, txt_name.Text, ascx_source, String.Empty, False)
                 End If
@@ -137,7 +137,6 @@ Namespace Webpages
 
                 If rc.use_count > 0 Then
                     Dim nc As NodeControl = Nothing
-                    Dim arr As New ArrayList
                     For Each nc In rc.node_controls
                         ' A shared control used by any node of another root keeps its unshare
                         ' button hidden, so other sites do not lose a control they use.
@@ -172,8 +171,8 @@ Namespace Webpages
 
         Protected Sub dwiz_Click(ByVal sender As Object, ByVal e As EventArgs)
             Dim dwiz As CommitWizard = DirectCast(sender, CommitWizard)
-            Dim retval As Integer = CInt(dwiz.CommandArgument)
-            RegisteredControl.DeleteControl(CInt(retval))
+            Dim control_id As Integer = CInt(dwiz.CommandArgument)
+            RegisteredControl.DeleteControl(control_id)
             ddl_ascx_editor.Items.Clear()
             If ddl_dir.SelectedValue = ddl_dir_editor.SelectedValue Then ddl_ascx.Items.Clear()
             BindPage()
