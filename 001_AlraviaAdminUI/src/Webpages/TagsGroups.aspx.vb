@@ -322,10 +322,10 @@ Partial Public Class TagsGroups
             ' This is the population deviation, dividing by N. Counts 2, 4, 6 give a mean of 4,
             ' squared errors 4+0+4 = 8, and sqrt(8/3) ≈ 1.63.
             Dim result As Double = Math.Sqrt(sumOfSquaredError / Groove.admin_root.tags.Count)
-            ' The deviation never drops below tags_min_occurance, so the bands cannot get narrower
+            ' The deviation never drops below tags_min_occurrence, so the bands cannot get narrower
             ' than that. If the minimum is 3 and the computed value is 1.63, 3 is used.
-            If result < Groove.admin_root.tags_min_occurance Then
-                Return Groove.admin_root.tags_min_occurance
+            If result < Groove.admin_root.tags_min_occurrence Then
+                Return Groove.admin_root.tags_min_occurrence
             Else
                 Return result
             End If

@@ -361,7 +361,7 @@ Public Class Root
     ''' Zero is both the start value and the result when the root has no tags. Tag counts 4, 2, 7
     ''' give 2. Each read reloads tags through GetTags.
     ''' </summary>
-    Public ReadOnly Property tags_min_occurance() As Integer
+    Public ReadOnly Property tags_min_occurrence() As Integer
         Get
             Dim min As Integer = 0
             Dim t As Tag = Nothing
@@ -375,7 +375,7 @@ Public Class Root
     ''' <summary>
     ''' Returns 0 when there are no tags. Counts 4, 2, 7 give 7.
     ''' </summary>
-    Public ReadOnly Property tags_max_occurance() As Integer
+    Public ReadOnly Property tags_max_occurrence() As Integer
         Get
             Dim max As Integer = 0
             Dim t As Tag = Nothing
