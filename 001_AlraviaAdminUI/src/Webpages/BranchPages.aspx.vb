@@ -310,7 +310,7 @@ Namespace Webpages
         ''' <summary>
         ''' method to check whether or not we can show the sort fields
         ''' </summary>
-        ''' <returns>True if parent is alphabetical</returns>
+        ''' <returns>True if the parent sorts its pages by hand</returns>
         Private Function ShowSortFields() As Boolean
             ' Root-level listings always show the sort fields.
             If parent_node Is Nothing Then Return True
